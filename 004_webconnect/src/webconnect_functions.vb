@@ -1,0 +1,98 @@
+Imports System.Net
+
+Public Class webconnect_functions
+    Public Shared Function Download(ByVal webFilePath As String, ByVal exeWorkingDir As String, ByVal fileType As String) As Boolean
+        Dim wc As New System.Net.WebClient
+        Try
+
+            Dim webFileName As String
+            Dim modelImg As New System.Uri(webFilePath)
+            webFileName = webFilePath.Remove(0, webFilePath.LastIndexOf("/") + 1)
+
+            If fileType = "Image" Then
+                If Not System.IO.File.Exists(exeWorkingDir & "/WebconnectImages/" & webFileName) Then
+                    wc.DownloadFile(modelImg, exeWorkingDir & "/" & webFileName)
+                Else
+                    System.IO.File.Copy(exeWorkingDir & "/WebconnectImages/" & webFileName, exeWorkingDir & "/" & webFileName, True)
+                End If
+
+            Else
+                'path & file name
+                wc.DownloadFile(modelImg, exeWorkingDir & "/" & webFileName)
+            End If
+
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+    Public Shared Function getRegistryEntries() As ArrayList
+        Try
+            Dim Uanme = ""
+            Dim Pword = ""
+            Dim LoginInfo As New ArrayList
+            Dim keyExists As Boolean
+            keyExists = My.Computer.Registry.CurrentUser.OpenSubKey("Software\LANVEDEX\Webconnect") Is Nothing
+            If keyExists = False Then
+                Uanme = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
+                Pword = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", "")
+
+
+                LoginInfo.Add(Uanme)
+                LoginInfo.Add(Pword)
+            Else
+                ' create if doesn't exist
+                My.Computer.Registry.CurrentUser.CreateSubKey("Software\LANVEDEX\Webconnect", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", "")
+                LoginInfo = Nothing
+            End If
+            Return LoginInfo
+
+        Catch ex As Exception
+            Dim LoginInfo As ArrayList = Nothing
+            Return LoginInfo
+        Finally
+            My.Computer.Registry.CurrentUser.Close()
+        End Try
+
+
+    End Function
+    Public Shared Sub writeRegistryEntries(ByVal uname As String, ByVal pword As String)
+        Try
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", uname)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", pword)
+
+        Catch ex As Exception
+
+        Finally
+            My.Computer.Registry.CurrentUser.Close()
+        End Try
+    End Sub
+    Public Shared Function getData() As DataTable
+        Dim wsdt As New DataTable
+
+        Return wsdt
+    End Function
+
+    Public Shared Function IsConnectionAvailable() As Boolean
+        ' Uses a http GET to see if http://www.google.com is reachable
+        Dim reachURL As New Uri("http://www.google.com/")
+        Dim wrq As System.Net.WebRequest
+
+        wrq = WebRequest.Create(reachURL)
+
+        Try
+
+            Dim wrs As System.Net.WebResponse = wrq.GetResponse
+            wrs.Close()
+            wrq = Nothing
+            Return True
+
+        Catch ex As WebException
+            wrq = Nothing
+            Return False
+        End Try
+    End Function
+
+End Class
