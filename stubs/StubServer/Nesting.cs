@@ -1,0 +1,7 @@
+// Part of the stand-in services: to be written.
+static class Nesting
+{
+    public static void Map(WebApplication app, string data)
+    {
+    }
+}
