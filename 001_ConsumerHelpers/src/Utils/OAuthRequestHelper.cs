@@ -78,8 +78,8 @@ namespace ConsumerHelpers.Utils {
                                 timeStamp,
                                 nonce,
                                 OAuthUtil.SignatureTypes.HMACSHA1,
-                                postData,
                                 version,
+                                postData,
                                 out  inner,
                                 out   header));
             // Only the header parameters and signature go into the final query.
