@@ -29,7 +29,7 @@ namespace ConsumerHelpers
         /// static readonly rather than const, so callers read the value at run time instead of
         /// having it copied into their own build.
         /// </summary>
-        public static readonly ResponseFormat DEFAULT_RESPONSE_FORMAT = ResponseFormat.json;
+        public static readonly ResponseFormat DEFAULT_RESPONSE_FORMAT = ResponseFormat.Json;
         public const DisplayMode DEFAULT_DISPLAY_MODE = DisplayMode.List;
 
         public const string X_ADS_ID = "x-ads-id";
