@@ -349,7 +349,7 @@ namespace NorleZa.JALRANIXHelpers
                 parentFolderId = "@root";
             }
 
-            var response = (StorageResponse)_webStorageConsumer.List(_nitrogenAccessToken, ResponseFormat.XML, parentFolderId, itemQuery, itemDepth);
+            var response = (StorageResponse)_webStorageConsumer.List(_nitrogenAccessToken, ResponseFormat.Xml, parentFolderId, itemQuery, null, null, null, null);
 
             if (response != null && response.Response != null && response.Response.Files != null)
             {
@@ -1082,7 +1082,7 @@ namespace NorleZa.JALRANIXHelpers
                 parentFolderId = "@root";
             }
 
-            var response = (StorageResponse)_webStorageConsumer.List(_nitrogenAccessToken, ResponseFormat.XML, parentFolderId, itemFilter, itemDepth);
+            var response = (StorageResponse)_webStorageConsumer.List(_nitrogenAccessToken, ResponseFormat.Xml, parentFolderId, itemFilter, null, null, null, null);
 
             if (response != null && response.Response != null)
             {
