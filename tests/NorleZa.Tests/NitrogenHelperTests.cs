@@ -27,6 +27,7 @@ namespace NorleZa.Tests
             string folder = Cloud.Folder(n);
             n.VoidToken();
             Assert.Throws<NullReferenceException>(() => n.GetStorageResponse(""));
+            Cloud.StoreSignIn(Cloud.Token, Cloud.Secret);
             n.UpdateToken();
             Assert.Contains(n.ListFolders(n.GetStorageResponse("")), f => f.id == folder);
         }
