@@ -42,7 +42,7 @@ namespace ConsumerHelpers.Utils {
                                 out  inner,
                                 out   header);
             // The signed query is rebuilt from the header parameters and the signature.
-            testUri = new Uri(accessUri + "?" + header + "&oauth_signature=" + signature);
+            testUri = new Uri(accessUri + "?" + header + "&oauth_signature=" + UrlUtils.UrlEncode(signature));
 
             return testUri;
         }
