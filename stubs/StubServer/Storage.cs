@@ -419,11 +419,4 @@ static class Storage
         await stream.CopyToAsync(memory);
         return memory.ToArray();
     }
-
-    // TEMPORARY until Identity.cs has IsAccessToken / UserOf: tokens "shim-<user guid>".
-    static class Identity
-    {
-        public static bool IsAccessToken(string token) => token.StartsWith("shim-");
-        public static string UserOf(string token) => token.Substring(5);
-    }
 }

@@ -30,7 +30,7 @@ namespace ConsumerHelpers.Tests
         {
             string token, secret;
             Assert.True(XAuthUtil.makeXAuthRequest(CloudConfig.AppSetting("identityOAuthConsumerKey"), CloudConfig.AppSetting("identityOAuthConsumerSecret"),
-                "demo", "demo", CloudConfig.AppSetting("identityOAuthAccessTokenURL"), out token, out secret));
+                "fabuser", "fabpass", CloudConfig.AppSetting("identityOAuthAccessTokenURL"), out token, out secret));
             return new[] { token, secret };
         }
 
