@@ -492,7 +492,7 @@ namespace ConsumerHelpers.Storage
                 categoryId = "@root";
 
             string geturl = RestClientHelper.GetStoredItemUrl(StoredItemType.Category, UserId, ServiceId, "@root", null, format, categoryId);
-            return StorageRestClient.ListCategory(_consumer, geturl, accessToken, ResponseFormat.Xml);
+            return StorageRestClient.ListCategory(_consumer, geturl, accessToken, format);
         }
 
         #endregion

@@ -153,7 +153,7 @@ namespace ConsumerHelpers.Storage
             {
                 throw new ArgumentException("folderId");
             }
-            if (String.IsNullOrEmpty(folderId))
+            if (String.IsNullOrEmpty(fileId))
             {
                 throw new ArgumentException("fileId");
             }
@@ -476,7 +476,7 @@ namespace ConsumerHelpers.Storage
             {
                 throw new ArgumentException("folderId");
             }
-            if (String.IsNullOrEmpty(folderId))
+            if (String.IsNullOrEmpty(fileId))
             {
                 throw new ArgumentException("fileId");
             }
