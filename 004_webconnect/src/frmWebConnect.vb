@@ -407,7 +407,7 @@ Public Class frmWebConnect
         itemIndex = e.DataRepeaterItem.ItemIndex 'set index
 
         imgLocation = dtSearch.Rows(itemIndex).Item("ModelImageFileName").ToString()
-        imgCacheLocation = exeWorkingDir & "\WebconnectImages\" & imgLocation.Substring(imgLocation.LastIndexOf("/"))
+        imgCacheLocation = exeWorkingDir & "/WebconnectImages/" & imgLocation.Substring(imgLocation.LastIndexOf("/"))
         pbox = CType(e.DataRepeaterItem.Controls("PictureBox1"), PictureBox)
 
         e.DataRepeaterItem.Controls("lblModelID").Text = dtSearch.Rows(itemIndex).Item("ModelID").ToString()

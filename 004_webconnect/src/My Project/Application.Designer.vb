@@ -10,6 +10,9 @@ Namespace My
             Me.IsSingleInstance = False
             Me.EnableVisualStyles = True
             Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+            'frmWebConnect calls the content service on the UI thread and waits; under Mono the call can wait for a
+            'step posted to the UI thread's synchronization context, so none is installed there.
+            Global.System.Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = False
         End Sub
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
