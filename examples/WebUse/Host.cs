@@ -1,3 +1,4 @@
+// Stand-in for the ASP.NET host (xsp4), which cannot start on this machine: a plain host for the web-use handler.
 using System;
 using System.IO;
 using System.Net;
