@@ -76,8 +76,8 @@ Public Class webconnect_functions
     End Function
 
     Public Shared Function IsConnectionAvailable() As Boolean
-        ' Uses a http GET to see if http://www.google.com is reachable
-        Dim reachURL As New Uri("http://www.google.com/")
+        ' Uses a http GET to see if the ConnectionCheckAddress setting is reachable
+        Dim reachURL As New Uri(My.Settings.ConnectionCheckAddress)
         Dim wrq As System.Net.WebRequest
 
         wrq = WebRequest.Create(reachURL)

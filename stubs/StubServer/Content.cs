@@ -30,7 +30,7 @@ static class Content
             new JsonSerializerOptions { PropertyNameCaseInsensitive = true });
         foreach (var m in catalogue.Models) AddSiteFiles(m);
         app.MapGet("/site/{**path}", (string path) =>
-            site.TryGetValue(path, out var bytes) ? Results.Bytes(bytes, "application/octet-stream") : Results.NotFound());
+            path == null ? Results.Text(string.Join("\n", site.Keys)) : site.TryGetValue(path, out var bytes) ? Results.Bytes(bytes, "application/octet-stream") : Results.NotFound());
         app.MapPost("/content/{**path}", async (HttpRequest request) =>
         {
             var body = (await XDocument.LoadAsync(request.Body, LoadOptions.None, default)).Root.Elements().First(e => e.Name.LocalName == "Body").Elements().First();

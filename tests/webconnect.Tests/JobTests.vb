@@ -178,6 +178,6 @@ Public Class JobTests
         webconnect_functions.writeRegistryEntries("user1", "secret")
         Assert.Equal({"user1", "secret"}, webconnect_functions.getRegistryEntries().Cast(Of String)())
         Assert.Equal(0, webconnect_functions.getData().Columns.Count)
-        Assert.False(webconnect_functions.IsConnectionAvailable()) ' no outside network on this machine
+        Assert.True(webconnect_functions.IsConnectionAvailable()) ' the ConnectionCheckAddress setting names the stand-in site
     End Sub
 End Class

@@ -21,6 +21,15 @@ Namespace My
                 Return CType(Me("SiteAddress"), String)
             End Get
         End Property
+
+        'Address that IsConnectionAvailable reaches to tell whether the network is up.
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5080/site/")> _
+        Public ReadOnly Property ConnectionCheckAddress() As String
+            Get
+                Return CType(Me("ConnectionCheckAddress"), String)
+            End Get
+        End Property
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
