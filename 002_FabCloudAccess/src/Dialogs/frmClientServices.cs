@@ -26,14 +26,14 @@ namespace FabCloudAccess.Dialogs
 
         /// <summary>
         /// Posts the stored access token and user GUID, plus the job id and name, to the configured
-        /// "landingpage" URL. With a null or empty job id or name, nothing is built or posted.
+        /// "landingPage" URL. With a null or empty job id or name, nothing is built or posted.
         /// </summary>
         public frmClientServices(String jobId, String jobName)
         {
             if (String.IsNullOrEmpty(jobId) || String.IsNullOrEmpty(jobName))
                 return;
 
-            Uri landingPage = new Uri(ConsumerHelpers.Config.CloudConfig.AppSetting("landingpage"));
+            Uri landingPage = new Uri(ConsumerHelpers.Config.CloudConfig.AppSetting("landingPage"));
             Dictionary<String, String> lstPostValues = new Dictionary<String, String>();
             lstPostValues.Add("ads-fab-token", RegistryTokenMangerHelper.GetRegKeyValue(CloudRegPath, "AccessToken"));
             lstPostValues.Add("userGUID", RegistryTokenMangerHelper.GetRegKeyValue(CloudRegPath, "UserGUID"));

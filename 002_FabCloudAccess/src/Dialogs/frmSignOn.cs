@@ -8,11 +8,9 @@ using FabCloudAccess.Properties;
 using System.Reflection;
 using System.Net.Http;
 using Newtonsoft.Json;
-using FabCloudAccess.JSONItems;
 using ConsumerHelpers.Storage.Response;
 using ConsumerHelpers.Storage;
 using ConsumerHelpers.Config;
-using FabCloudAccess.JSONItems.Response;
 using NorleZa.JALRANIXHelpers;
 
 namespace FabCloudAccess.Dialogs

@@ -540,7 +540,7 @@ namespace FabCloudAccess.Helpers
             {
                 Uri urlUserServices = new Uri(CloudConfig.AppSetting("identityUserEntitlements") +
                                               userGuid + 
-                                              "?format=xml");
+                                              "?format=json");
 
                 //call to generate oauth header
                 oauthHeader = OAuthUtil.GetOAuthHeader(urlUserServices,
