@@ -1,12 +1,12 @@
 using System;
 using System.IO;
 using ConsumerHelpers.Storage.Response.XML;
-using ConsumerHelpers.Utils;
+using System.Net;
+using ConsumerHelpers.Storage;
 using ConsumerHelpers.Config;
 using FabCloudAccess.Helpers;
 using NorleZa.JALRANIXHelpers;
 using NorleZa.RegistryHelpers;
-using Microsoft.Win32;
 
 namespace HostExample
 {
@@ -44,20 +44,30 @@ namespace HostExample
             switch (name)
             {
                 case "SignIn":
-                    // What the sign-in dialog leaves behind: the user's token pair in the registry.
+                {
+                    // Signs in as the sign-in dialog does, with the page's approval sent as a plain
+                    // GET (Mono's browser can't show the page); then stores what the dialog stores.
                     new AuthHelper().Initialise(StorageConfigDir());
-                    if (!XAuthUtil.makeXAuthRequest(CloudConfig.AppSetting("identityOAuthConsumerKey"), CloudConfig.AppSetting("identityOAuthConsumerSecret"),
-                        a[0], a[1], CloudConfig.AppSetting("identityOAuthAccessTokenURL"), out string token, out string secret))
+                    var consumer = new DesktopStorageConsumer(CloudConfig.AppSetting("identityOAuthConsumerKey"), CloudConfig.AppSetting("identityOAuthConsumerSecret"));
+                    Uri page = consumer.RequestUserAuthorization(null, out string requestToken);
+                    try
                     {
-                        Console.WriteLine("sign-in failed");
-                        return true;
+                        new WebClient().DownloadString(page + "&user=" + Uri.EscapeDataString(a[0]) + "&password=" + Uri.EscapeDataString(a[1]) + "&allow=1");
+                        var response = consumer.ProcessUserAuthorization(requestToken, null);
+                        string key = RegistryConstants.FABRICATION_CLOUD_KEY;
+                        RegistryTokenMangerHelper.UpdateRegKey(key, "UserName", response.ExtraData["x_oauth_user_name"]);
+                        RegistryTokenMangerHelper.UpdateRegKey(key, "UserGUID", response.ExtraData["x_oauth_user_guid"]);
+                        RegistryTokenMangerHelper.UpdateRegKey(key, "SessionHandle", response.ExtraData["oauth_session_handle"]);
+                        RegistryTokenMangerHelper.UpdateRegKey(key, "TokenExpires", response.ExtraData["oauth_expires_in"]);
+                        RegistryTokenMangerHelper.UpdateRegKey(key, "TokenIssued", DateTime.UtcNow.ToString());
+                        Console.WriteLine("signed in: " + a[0]);
                     }
-                    Registry.CurrentUser.CreateSubKey(RegistryConstants.FABRICATION_CLOUD_KEY).Close();
-                    RegistryTokenMangerHelper.UpdateRegKey(RegistryConstants.FABRICATION_CLOUD_KEY, RegistryConstants.ACCESS_TOKEN, token);
-                    RegistryTokenMangerHelper.UpdateRegKey(RegistryConstants.FABRICATION_CLOUD_KEY, RegistryConstants.SECRET, secret);
-                    RegistryTokenMangerHelper.UpdateRegKey(RegistryConstants.FABRICATION_CLOUD_KEY, RegistryConstants.USER_NAME, a[0]);
-                    Console.WriteLine("signed in: " + a[0]);
+                    catch (WebException ex)
+                    {
+                        Console.WriteLine("sign-in failed: " + ex.Message);
+                    }
                     return true;
+                }
                 case "GetRootFolder":
                     Console.WriteLine(new NitrogenHelper().GetRootFolder(int.Parse(a[0])));
                     return true;
