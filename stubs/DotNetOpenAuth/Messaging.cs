@@ -48,7 +48,8 @@ namespace DotNetOpenAuth.Messaging
         }
     }
 
-    /// <summary>A received HTTP response, error statuses included.</summary>
+    /// <summary>A received HTTP response, error statuses included; the body is read at once, so
+    /// the connection goes back to the pool whether or not the caller closes the stream.</summary>
     public class IncomingWebResponse
     {
         private StreamReader _reader;
@@ -57,7 +58,13 @@ namespace DotNetOpenAuth.Messaging
         {
             Status = response.StatusCode;
             Headers = response.Headers;
-            ResponseStream = response.GetResponseStream();
+            var body = new MemoryStream();
+            using (response)
+            {
+                response.GetResponseStream().CopyTo(body);
+            }
+            body.Position = 0;
+            ResponseStream = body;
         }
 
         public HttpStatusCode Status { get; private set; }
