@@ -1,11 +1,9 @@
-// Stand-in for the model add-in that ProcessHelper.GlueIt loads: the class and the two methods it
-// calls, recording what they are given in calls.txt beside this assembly (one line per call).
-// Install: write the manifest the code looks for, BIM360GlueFabrication2015Addin.addin, in
-// Autodesk/Fabrication/Addins/2015/ under the user's application-data folder (Mono: $XDG_CONFIG_HOME,
-// else ~/.config) or the machine's (Mono: /usr/share); run under MONO_IOMAP=all so the code's Windows
-// path maps there. Content:
+// Stand-in for the model add-in that ProcessHelper.GlueIt loads: the class (named as addinType
+// there) and the two methods it calls, recording what they are given in calls.txt beside this
+// assembly (one line per call). Install: the manifest that GlueIt looks for (xmlFileName under
+// pathToAddin in the user's application-data folder; Mono on Linux: $XDG_CONFIG_HOME or ~/.config),
 //   <Addins><AddIn><Assembly>/full/path/GlueItAddin.dll</Assembly>
-//   <FullClassName>BIM360GlueFabricationAddin.GlueFabricationAddin</FullClassName></AddIn></Addins>
+//   <FullClassName>(addinType)</FullClassName></AddIn></Addins>
 using System;
 using System.IO;
 
