@@ -3,9 +3,12 @@
 // state query moves a job one step on (1 queued, 2 nesting, 3 finished; 4 cancelled), and a finished
 // job's download returns its result file. Answers are the CloudNestResponse JSON
 // { ResponseMessage, AdditionalData }; errors are status codes with a ResponseMessage.
+// The landing page (POST from the cloud services dialog, GET for a reload) lists the user's jobs with
+// links back to itself whose query (exitcode=1|2|3, jobId) tells the dialog what was chosen.
 // Test hook: PUT /nest-test/health/{prefix}/{code} makes that prefix's health check answer {code}
 // (200 makes it healthy again).
 using System.Collections.Concurrent;
+using Microsoft.Extensions.Primitives;
 
 static class Nesting
 {
@@ -22,6 +25,7 @@ static class Nesting
         foreach (var prefix in new[] { "nest", "nest-elb" })
         {
             var g = app.MapGroup("/" + prefix);
+            g.MapMethods("/", new[] { "GET", "POST" }, async (HttpRequest request) => await LandingPage(prefix, request));
             g.MapGet("/health/health-check.aspx", () =>
                 health.TryGetValue(prefix, out int code) && code != 200 ? Results.StatusCode(code) : Results.Text("OK"));
             g.MapPost("/api/v1/user/{guid}/jobs", async (string guid, HttpRequest request) =>
@@ -42,7 +46,7 @@ static class Nesting
             g.MapGet("/api/v1/user/{guid}/job/{id}/state", (string guid, string id, HttpRequest request) => WithJob(guid, id, request, job =>
             {
                 if (job.State < Finished) job.State++;
-                return Reply(200, new[] { "", "Queued", "Nesting", "Finished", "Cancelled" }[job.State], job.State.ToString());
+                return Reply(200, StateNames[job.State], job.State.ToString());
             }));
             g.MapGet("/api/v1/user/{guid}/job/{id}/download", (string guid, string id, HttpRequest request) => WithJob(guid, id, request, job =>
                 job.State == Finished ? Results.Bytes(job.File, "application/octet-stream", Path.GetFileNameWithoutExtension(job.Name) + ".nsj")
@@ -60,6 +64,29 @@ static class Nesting
                 return Reply(200, "The nest job was marked for deletion.");
             }));
         }
+    }
+
+    static readonly string[] StateNames = { "", "Queued", "Nesting", "Finished", "Cancelled" };
+
+    static async Task<IResult> LandingPage(string prefix, HttpRequest request)
+    {
+        if (request.Query.ContainsKey("exitcode")) return Results.Content("<html><body><p>Done.</p></body></html>", "text/html");
+        IEnumerable<KeyValuePair<string, StringValues>> values = request.HasFormContentType ? await request.ReadFormAsync() : request.Query;
+        var form = values.ToDictionary(v => v.Key, v => v.Value.ToString());
+        string Value(string key) => form.TryGetValue(key, out var v) ? v : "";
+        if (Value("ads-fab-token") == "") return Results.Content("<html><body><p>No access token was sent.</p></body></html>", "text/html", null, 401);
+        string link = "/" + prefix + "/?exitcode=";
+        var html = new System.Text.StringBuilder("<html><body><h1>Cloud nesting</h1><p>Job " +
+            System.Net.WebUtility.HtmlEncode(Value("jobName")) + " (" + System.Net.WebUtility.HtmlEncode(Value("jobId")) + ")</p><ul>");
+        if (users.TryGetValue(Value("userGUID"), out var jobs))
+            lock (jobs)
+                foreach (var job in jobs.Values)
+                {
+                    string id = Uri.EscapeDataString(job.Id);
+                    html.Append("<li>" + System.Net.WebUtility.HtmlEncode(job.Name) + " (" + job.Id + ", " + StateNames[job.State] + ") " +
+                        "<a href=\"" + link + "1&amp;jobId=" + id + "\">Download</a> <a href=\"" + link + "3&amp;jobId=" + id + "\">Cancel</a></li>");
+                }
+        return Results.Content(html.Append("</ul><a href=\"" + link + "2\">Close</a></body></html>").ToString(), "text/html");
     }
 
     // The header carries the URL-encoded access token.
