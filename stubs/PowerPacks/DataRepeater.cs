@@ -27,6 +27,7 @@ namespace Microsoft.VisualBasic.PowerPacks
             "SizeMode", "WaitOnLoad", "BorderStyle", "TextAlign", "GripStyle", "RenderMode", "ImageScalingSize", "Margin", "Padding",
             "DisplayStyle", "Image", "ImageTransparentColor", "ToolTipText", "BorderColor", "CornerRadius" };
         static readonly PropertyInfo EventsProperty = typeof(Component).GetProperty("Events", BindingFlags.Instance | BindingFlags.NonPublic);
+        static readonly PropertyInfo DoubleBufferedProperty = typeof(Control).GetProperty("DoubleBuffered", BindingFlags.Instance | BindingFlags.NonPublic);
         object dataSource;
         int currentItemIndex = -1;
 
@@ -78,6 +79,9 @@ namespace Microsoft.VisualBasic.PowerPacks
             copy.Enter += (s, e) => currentItemIndex = index;
             CopyProperties(template, copy);
             copy.Visible = template.Visible;
+            // Under Mono, a double-buffered PictureBox showing an image at the image's own size stays blank
+            // until it is covered and uncovered, so the copies paint straight to the screen.
+            if (copy is PictureBox) DoubleBufferedProperty.SetValue(copy, false);
             foreach (Control child in template.Controls) copy.Controls.Add(Copy(child, index));
             if (template is ToolStrip strip)
                 foreach (ToolStripItem button in strip.Items)
