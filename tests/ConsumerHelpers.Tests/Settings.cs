@@ -10,7 +10,8 @@ namespace System.Runtime.CompilerServices
 
 namespace ConsumerHelpers.Tests
 {
-    /// <summary>Points CloudConfig at the FabCloud.config copied beside the tests before any test runs.</summary>
+    /// <summary>Points CloudConfig at the FabCloud.config copied beside the tests before any test runs
+    /// (NorleZa.Tests compiles this file too).</summary>
     internal static class Settings
     {
         [ModuleInitializer]

@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Runtime.CompilerServices;
 using ConsumerHelpers.Config;
 using ConsumerHelpers.Utils;
 using Microsoft.Win32;
@@ -11,24 +10,8 @@ using Xunit;
 // The storage consumers share one OAuth consumer, so the tests run one at a time.
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
-namespace System.Runtime.CompilerServices
-{
-    [AttributeUsage(AttributeTargets.Method)]
-    internal sealed class ModuleInitializerAttribute : Attribute { }
-}
-
 namespace NorleZa.Tests
 {
-    /// <summary>Points CloudConfig at the FabCloud.config copied beside the tests before any test runs.</summary>
-    internal static class Settings
-    {
-        [ModuleInitializer]
-        internal static void Use()
-        {
-            CloudConfigHelper.configPath = AppDomain.CurrentDomain.BaseDirectory;
-        }
-    }
-
     /// <summary>A user signed in once through the sign-in stand-in (a user of stubs/StubServer/Data/identity).</summary>
     internal static class Cloud
     {
