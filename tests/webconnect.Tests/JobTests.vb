@@ -158,7 +158,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub W8_CloseWithoutDownload()
-        Dim r = Ui.Run({"-xml=import.xml", "-metric"}, Sub(u) u.Form.Close())
+        Dim r = Ui.Run({"-metric", "-xml=import.xml"}, Sub(u) u.Form.Close())
         Dim o = XDocument.Load(Path.Combine(r.Dir, "import.xml")).Root.Element("object")
         Assert.Equal("Download1|aborted", o.@id & "|" & o.@status)
     End Sub

@@ -384,7 +384,7 @@ namespace FabCloudAccess.Helpers
                     // parses under the same culture. The expiry check treats it as UTC.
                     RegistryTokenMangerHelper.UpdateRegKey("Software\\Autodesk\\Fabrication\\Cloud Services",
                                                            "TokenIssued",
-                                                           oauthSession.AccessToken.TokenObtained.ToString());
+                                                           oauthSession.AccessToken.TokenObtained.ToUniversalTime().ToString());
                     canRefresh = true;
 
                 }
