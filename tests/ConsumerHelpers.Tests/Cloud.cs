@@ -9,8 +9,7 @@ using DotNetOpenAuth.OAuth.Messages;
 using Microsoft.Win32;
 using Xunit;
 
-// The web consumers keep their consumer in static fields and the sign-in sits in one registry key,
-// so the tests run one at a time.
+// The sign-in sits in one registry key, so the tests run one at a time.
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace ConsumerHelpers.Tests

@@ -89,7 +89,7 @@ namespace ConsumerHelpers.Tests
             using (var key = Registry.ClassesRoot.CreateSubKey(".fabt"))
                 key.SetValue("Content Type", "application/x-fabt");
             Assert.Equal("application/x-fabt", FileUtils.GetContentType("part.FABT"));
-            Assert.Equal("application/octetstream", FileUtils.GetContentType("part.fabq"));
+            Assert.Equal("application/octet-stream", FileUtils.GetContentType("part.fabq"));
         }
 
         /// <summary>A web site whose files lie under root.</summary>

@@ -17,8 +17,7 @@ using Xunit;
 namespace ConsumerHelpers.Tests
 {
     /// <summary>
-    /// Jobs C4-C9 against the storage stand-in on 127.0.0.1:5080. One collection: the consumers
-    /// keep their OAuth consumer in static fields, so these run one at a time.
+    /// Jobs C4-C9 against the storage stand-in on 127.0.0.1:5080, one at a time.
     /// </summary>
     [Collection("storage")]
     public class StorageTests
@@ -70,6 +69,24 @@ namespace ConsumerHelpers.Tests
             Assert.Null(c.List(Token, folder).Response.Files);
         }
 
+        [Fact]
+        public void Each_consumer_signs_with_its_own_users_token()
+        {
+            var first = Consumer();
+            string token, secret;
+            Assert.True(XAuthUtil.makeXAuthRequest(CloudConfig.AppSetting("identityOAuthConsumerKey"), CloudConfig.AppSetting("identityOAuthConsumerSecret"),
+                "demo", "demo", CloudConfig.AppSetting("identityOAuthAccessTokenURL"), out token, out secret));
+            var second = new WebStorageConsumer(token, secret, CloudConfig.AppSetting("serviceId"));
+            Assert.NotNull(first.List(Token, "@root"));
+            Assert.NotNull(second.List(token, "@root"));
+        }
+
+        [Fact]
+        public void Listed_sizes_past_2_GB_are_kept()
+        {
+            Assert.Equal(3000000000L, new StorageItem(new StoredItem { fileSize = 3000000000L }, false).Size);
+        }
+
         [Fact] // C5
         public void Folders_are_created_renamed_listed_and_purged()
         {
@@ -116,6 +133,7 @@ namespace ConsumerHelpers.Tests
             var list = (CategoryResponse)c.ListCategory(Token, ResponseFormat.Xml, cat.id);
             Assert.Equal("Sheet metal", list.ParentFolder.name);
             Assert.Equal(sub.id, list.Response.Folders.Single().id);
+            Assert.True(((Dictionary<string, object>)c.ListCategory(Token, ResponseFormat.Json, cat.id)).ContainsKey("Folders"));
 
             c.DeleteCategory(Token, cat.id);
             Assert.Equal(HttpStatusCode.NotFound, c.HeadCategory(Token, sub.id, out headers));
@@ -157,6 +175,7 @@ namespace ConsumerHelpers.Tests
             var tokens = TokenManagerFactory.GetTokenManager(TokenManagerType.InMemoryTokenManager);
             tokens.insertAuthorisedTokenSecret(User.Value[0], User.Value[1]);
             var signed = new SharedWebConsumer(tokens);
+            new SharedWebConsumer();
             Assert.Equal(HttpStatusCode.OK, signed.HeadFile(Token, hash, out headers));
             Assert.Equal("closed", Encoding.UTF8.GetString(signed.GetFile(Token, hash, out headers)));
         }
@@ -209,6 +228,9 @@ namespace ConsumerHelpers.Tests
                 CloudConfig.AppSetting("identityOAuthConsumerSecret-Provisioner"), "fabrication", ConsumerConstants.ME_USER, "@root"));
             Assert.Equal(HttpStatusCode.Unauthorized, ((HttpWebResponse)ex.Response).StatusCode);
             Assert.Null(new WebStorageConsumer().PostFile2Legged("@root", Guid.NewGuid().ToString(), new string[0]));
+            WebHeaderCollection headers;
+            Assert.Throws<ArgumentException>(() => StorageRestClient.GetFile2LeggedOAuth("k", "s", "fabrication", "u", "@root", "", out headers));
+            Assert.Throws<ArgumentException>(() => StorageRestClient.DeleteFile2LeggedOAuth("k", "s", "fabrication", "u", "@root", ""));
         }
 
         [Fact]

@@ -42,12 +42,12 @@ namespace ConsumerHelpers.Storage
         /// <summary>
         /// The token manager type to use
         /// </summary>
-        private static ITokenManager _tokenManager;
+        private ITokenManager _tokenManager;
 
         /// <summary>
         /// The OAuth 1.0A Consumer
         /// </summary>
-        private static WebConsumer _consumer;        
+        private WebConsumer _consumer;        
 
         /// <summary>
         /// Default Ctor
@@ -55,8 +55,6 @@ namespace ConsumerHelpers.Storage
         /// </summary>
         public SharedWebConsumer()
         {
-            // _tokenManager and _consumer are static, so each new instance replaces them for all
-            // instances.
             _tokenManager = TokenManagerFactory.GetTokenManager(TokenManagerType.InMemoryTokenManager);
             _tokenManager.ConsumerKey = ConsumerKey;
             _tokenManager.ConsumerSecret = ConsumerSecret;
@@ -97,9 +95,11 @@ namespace ConsumerHelpers.Storage
             request.Method = "HEAD";
             try
             {
-                var response = (HttpWebResponse) request.GetResponse();
-                headers = response.Headers;
-                return response.StatusCode;
+                using (var response = (HttpWebResponse) request.GetResponse())
+                {
+                    headers = response.Headers;
+                    return response.StatusCode;
+                }
             }
             catch (System.Net.WebException wex)
             {
@@ -107,6 +107,7 @@ namespace ConsumerHelpers.Storage
                 // a token; any other error is thrown again.
                 if (wex.Status == WebExceptionStatus.ProtocolError && ((HttpWebResponse)wex.Response).StatusCode == HttpStatusCode.Unauthorized)
                 {
+                    wex.Response.Close();
                     headers = new WebHeaderCollection();
                     return HttpStatusCode.Unauthorized;
                 }                
@@ -187,9 +188,11 @@ namespace ConsumerHelpers.Storage
             var request = (HttpWebRequest)WebRequest.Create(url);
             request.Method = "GET";
             // Unlike the unsigned HeadFile, a 401 here comes back as a WebException.
-            var resp = (HttpWebResponse)request.GetResponse();
-            headers = resp.Headers;
-            return RestClientHelper.ReadResponseStream(resp.GetResponseStream());
+            using (var resp = (HttpWebResponse)request.GetResponse())
+            {
+                headers = resp.Headers;
+                return RestClientHelper.ReadResponseStream(resp.GetResponseStream());
+            }
         }        
 
         /// <summary>

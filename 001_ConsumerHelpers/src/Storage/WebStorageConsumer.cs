@@ -29,8 +29,8 @@ namespace ConsumerHelpers.Storage
         private string _consumerKey_2Legged;
         private string _consumerSecret_2Legged;
 
-        private static ITokenManager _tokenManager;
-        private static WebConsumer _consumer;
+        private ITokenManager _tokenManager;
+        private WebConsumer _consumer;
 
         private string _userAccessToken;
         private string _userAccessTokenSecret;

@@ -633,22 +633,23 @@ namespace ConsumerHelpers.Storage
                 // The content type is derived from the file name alone, not from the file's
                 // contents.
                 req.ContentType = RestClientHelper.GetContentType(Path.GetFileName(fileName));
-                Stream stream = req.GetRequestStream();
-
+                using (Stream stream = req.GetRequestStream())
                 // fileName is opened as a local path here, so it must exist on this machine and be
                 // readable.
-                FileStream fileStream = new FileStream(fileName, FileMode.Open, FileAccess.Read);
-                byte[] bytes = new byte[4096];
-                int numBytes = 0;
-                while ((numBytes = fileStream.Read(bytes, 0, bytes.Length)) != 0)
+                using (FileStream fileStream = new FileStream(fileName, FileMode.Open, FileAccess.Read))
                 {
-                    stream.Write(bytes, 0, numBytes);
-                }
+                    byte[] bytes = new byte[4096];
+                    int numBytes = 0;
+                    while ((numBytes = fileStream.Read(bytes, 0, bytes.Length)) != 0)
+                    {
+                        stream.Write(bytes, 0, numBytes);
+                    }
 
-                fileStream.Close();
-                // The request stream must be closed to finish the chunked body before GetResponse
-                // is called.
-                stream.Close();
+                    fileStream.Close();
+                    // The request stream must be closed to finish the chunked body before GetResponse
+                    // is called.
+                    stream.Close();
+                }
             }
             var response = req.GetResponse();
             return RestClientHelper.ExtractStorageResponse(response);

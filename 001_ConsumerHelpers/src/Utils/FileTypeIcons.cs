@@ -2,6 +2,7 @@ using System;
 using System.Web;
 using System.IO;
 using System.Collections.Generic;
+using System.Collections.Concurrent;
 
 namespace ConsumerHelpers.Utils
 {
@@ -15,9 +16,9 @@ namespace ConsumerHelpers.Utils
 
         /// <summary>
         /// Cache of file existence checks, kept for the life of the process and shared across
-        /// requests, with no locking around it.
+        /// requests, so it is a concurrent dictionary.
         /// </summary>
-        static Dictionary<string, bool> _pathIsToValidFile = new Dictionary<string, bool>();
+        static ConcurrentDictionary<string, bool> _pathIsToValidFile = new ConcurrentDictionary<string, bool>();
 
         public static string GetUrlForFileTypeIcon(string fileNameWithExtension, FileIconType iconType)
         {

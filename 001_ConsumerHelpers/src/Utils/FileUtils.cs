@@ -11,13 +11,15 @@ namespace ConsumerHelpers.Utils
         /// </summary>
         public static String GetContentType(String fileName)
         {
-            String contentType = "application/octetstream";
+            String contentType = "application/octet-stream";
             // Throws if fileName is null, since Path.GetExtension then returns null.
             String ext = Path.GetExtension(fileName).ToLower();
-            RegistryKey rk = Registry.ClassesRoot.OpenSubKey(ext);
-            if (rk != null && rk.GetValue("Content Type") != null)
+            using (RegistryKey rk = Registry.ClassesRoot.OpenSubKey(ext))
             {
-                contentType = rk.GetValue("Content Type").ToString();
+                if (rk != null && rk.GetValue("Content Type") != null)
+                {
+                    contentType = rk.GetValue("Content Type").ToString();
+                }
             }
             return contentType;
         }

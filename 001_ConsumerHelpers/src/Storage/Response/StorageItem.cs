@@ -42,9 +42,8 @@ namespace ConsumerHelpers.Storage.Response
             
                 try
                 {
-                    // Convert.ToInt32 limits Size to about 2 GB even though the property is long;
-                    // a bad, too large or missing value gives 0 instead of an exception.
-                    Size = Convert.ToInt32(fileElement.fileSize);
+                    // A bad, too large or missing value gives 0 instead of an exception.
+                    Size = Convert.ToInt64(fileElement.fileSize);
                 }
                 catch (FormatException)
                 {

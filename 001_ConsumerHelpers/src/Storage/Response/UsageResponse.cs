@@ -14,8 +14,8 @@ namespace ConsumerHelpers.Storage.Response
         public UsageResponse(Usage usage)
         {
             // Only the entry with serviceId "my" is read; when none matches, both values stay
-            // null. A null Service array throws.
-            ServiceType theUsage = usage.Service.ToList().Find(s => s.serviceId == "my");
+            // null, as they do when the reply has no service entries.
+            ServiceType theUsage = usage.Service?.ToList().Find(s => s.serviceId == "my");
             if (theUsage != null)
             {
                 CurrentUsage = theUsage.CurrentUsage;
