@@ -98,6 +98,19 @@ namespace NorleZa.Tests
         }
 
         [Fact]
+        public void HandleCallsOnAListingWithOnlyFoldersOrOnlyFiles()
+        {
+            var n = Cloud.Web();
+            string folder = Cloud.Folder(n);
+            Assert.True(n.CreateFolder("Sub", folder, out string sub));
+            Assert.True(n.UploadFile(Cloud.LocalFile("a.txt", "a"), out string file, sub));
+            n.GetStorageObjects(folder, out int files, out int folders, out int handle);
+            Assert.False(n.GetFileInfo(0, handle, out string name, out string id, out string ext, out long created, out long modified, out long size));
+            n.GetStorageObjects(sub, out files, out folders, out handle);
+            Assert.False(n.GetFolderInfo(0, handle, out name, out id));
+        }
+
+        [Fact]
         public void HandlesAreNotReusedUntilTheContainerEmpties()
         {
             var n = Cloud.Web();
@@ -158,7 +171,7 @@ namespace NorleZa.Tests
             string folder = Cloud.Folder(n);
             Assert.False(n.UploadFile("x", Posted("p1.txt", "p2.txt"), out string id, folder));
             Assert.Equal("", id);
-            Assert.Equal(2, n.ListFiles(n.GetStorageResponse(folder)).Length);
+            Assert.Equal(new[] { "p1.txt", "p2.txt" }, n.ListFiles(n.GetStorageResponse(folder)).Select(f => f.name).OrderBy(f => f));
         }
 
         [Fact]
@@ -241,12 +254,13 @@ namespace NorleZa.Tests
             Assert.Equal(HttpStatusCode.Unauthorized, code);
         }
 
-        /// <summary>A request as ASP.NET hands it to a web app, with the named files posted.</summary>
+        /// <summary>A request as ASP.NET hands it to a web app, with the named files posted under one
+        /// field, as a multi-select file input sends them.</summary>
         private static HttpRequest Posted(params string[] names)
         {
             var body = new StringBuilder();
             foreach (string name in names)
-                body.Append("--B\r\nContent-Disposition: form-data; name=\"" + name + "\"; filename=\"" + name + "\"\r\nContent-Type: text/plain\r\n\r\nposted content\r\n");
+                body.Append("--B\r\nContent-Disposition: form-data; name=\"files\"; filename=\"" + name + "\"\r\nContent-Type: text/plain\r\n\r\nposted content\r\n");
             body.Append("--B--\r\n");
             return new HttpContext(new PostRequest(Encoding.UTF8.GetBytes(body.ToString()))).Request;
         }

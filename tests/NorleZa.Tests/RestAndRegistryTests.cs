@@ -81,12 +81,13 @@ namespace NorleZa.Tests
         }
 
         [Fact]
-        public void AMissingKeyIsNotCreated()
+        public void AMissingKeyReadsEmptyAndIsMadeOnWrite()
         {
             string key = Key + @"\" + Guid.NewGuid().ToString("N");
             Assert.Equal("", RegistryTokenMangerHelper.GetRegKeyValue(key, "AccessToken"));
             Assert.False(RegistryTokenMangerHelper.ClearRegKeys(key));
-            Assert.Throws<NullReferenceException>(() => RegistryTokenMangerHelper.UpdateRegKey(key, "AccessToken", "abc"));
+            RegistryTokenMangerHelper.UpdateRegKey(key, "AccessToken", "abc");
+            Assert.Equal("abc", RegistryTokenMangerHelper.GetRegKeyValue(key, "AccessToken"));
         }
     }
 }

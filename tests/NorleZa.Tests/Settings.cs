@@ -7,7 +7,7 @@ using NorleZa.JALRANIXHelpers;
 using NorleZa.RegistryHelpers;
 using Xunit;
 
-// The storage consumers share one OAuth consumer, so the tests run one at a time.
+// The sign-in sits in one registry key, so the tests run one at a time.
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace NorleZa.Tests

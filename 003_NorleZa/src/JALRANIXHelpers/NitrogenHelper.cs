@@ -441,9 +441,9 @@ namespace NorleZa.JALRANIXHelpers
             if (storage_object != null) // valid so get the specified item.
             {
                 StoredItem[] item_files = storage_object.Files;
-                // This check amounts to index < Count. An index past the end returns false with
-                // the defaults set above.
-                if (index <= item_files.Count() - 1)
+                // This check amounts to index < Count. An index past the end, or a listing without
+                // files, returns false with the defaults set above.
+                if (item_files != null && index <= item_files.Count() - 1)
                 {
                     var item = item_files[index];
                     fileName = item.name;
@@ -506,9 +506,9 @@ namespace NorleZa.JALRANIXHelpers
             if (storage_object != null) // valid so get the specified item.
             {
                 StoredItem[] item_folders = storage_object.Folders;
-                // This check amounts to index < Count. An index past the end returns false with
-                // empty name and id.
-                if (index <= item_folders.Count() - 1)
+                // This check amounts to index < Count. An index past the end, or a listing without
+                // folders, returns false with empty name and id.
+                if (item_folders != null && index <= item_folders.Count() - 1)
                 {
                     var item = item_folders[index];
                     folderName = item.name;
@@ -615,7 +615,7 @@ namespace NorleZa.JALRANIXHelpers
 
             foreach (string fileTag in request.Files)
             {
-                HttpPostedFile file = request.Files[fileTag];
+                HttpPostedFile file = request.Files[i];
                 _files[i] = file;
                 i++;
             }
@@ -1401,7 +1401,7 @@ namespace NorleZa.JALRANIXHelpers
                         // if we are successful we need to retrieve the new file Id
 
                         var files = response.Response.Files.Where(i => i.name == newFileName);
-                        newFileId = files.First().id;
+                        if (files.Any()) newFileId = files.First().id;
 
 
                         // mark the object as success - doesn't really matter if we can't retrieve the new file id, the new file exists.
@@ -1450,7 +1450,8 @@ namespace NorleZa.JALRANIXHelpers
             // Worked example for "Report.txt". Index "0" gives "Report Copy.txt". Index "1" on
             // that gives "Report Copy(1).txt", because the stem ends in "copy". Index "2" on
             // "Report Copy(1).txt" matches "copy(1)", cuts the trailing "1)" and gives "Report
-            // Copy(2).txt". Each step expects the name made by the previous index.
+            // Copy(2).txt"; "Report Copy(10).txt" with index "11" loses "10)". Each step expects
+            // the name made by the previous index.
             if (index != "0")
             {
                 prevIndex = (Convert.ToInt32(index) - 1).ToString();
@@ -1458,7 +1459,7 @@ namespace NorleZa.JALRANIXHelpers
                 // alike. The extension is split off first and put back unchanged.
                 if (CurrentFileNameWithoutExtenstion.ToLower().EndsWith("copy(" + prevIndex + ")"))
                 {
-                    newFileName = CurrentFileNameWithoutExtenstion.Substring(0, CurrentFileNameWithoutExtenstion.Length - 2) + index + ")" + Extension;
+                    newFileName = CurrentFileNameWithoutExtenstion.Substring(0, CurrentFileNameWithoutExtenstion.Length - prevIndex.Length - 1) + index + ")" + Extension;
                 }
                 else if (CurrentFileNameWithoutExtenstion.ToLower().EndsWith("copy"))
                 {

@@ -18,10 +18,9 @@ namespace NorleZa.JALRANIXHelpers
         /// <param name="value"></param>
         public static void UpdateRegKey(string key, string valueName, string value)
         {
-            // Opens the key under HKEY_CURRENT_USER for writing. OpenSubKey does not create keys,
-            // so the key must already exist.
-            RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree);
-            CurrentUserKey.SetValue(valueName, value, RegistryValueKind.String);
+            // Opens the key under HKEY_CURRENT_USER for writing, creating it when it is missing.
+            using (RegistryKey CurrentUserKey = Registry.CurrentUser.CreateSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
+                CurrentUserKey.SetValue(valueName, value, RegistryValueKind.String);
         }
 
         /// <summary>
@@ -32,7 +31,7 @@ namespace NorleZa.JALRANIXHelpers
         /// <returns></returns>
         public static string GetRegKeyValue(string key, string valueName)
         {
-            RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree);
+            using (RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
             try
             {
                 // A missing key and a missing value both end up here as a null dereference. Either
@@ -54,15 +53,17 @@ namespace NorleZa.JALRANIXHelpers
         {
             try
             {
-                RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree);
-                // Only values directly under this key are deleted. Subkeys and their values are
-                // kept.
-                string[] nameValues = CurrentUserKey.GetValueNames();
-                foreach (string nameVal in nameValues)
+                using (RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
                 {
-                    CurrentUserKey.DeleteValue(nameVal);
+                    // Only values directly under this key are deleted. Subkeys and their values are
+                    // kept.
+                    string[] nameValues = CurrentUserKey.GetValueNames();
+                    foreach (string nameVal in nameValues)
+                    {
+                        CurrentUserKey.DeleteValue(nameVal);
+                    }
+                    return true;
                 }
-                return true;
             }
             catch (Exception)
             {
