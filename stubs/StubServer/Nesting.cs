@@ -5,8 +5,9 @@
 // { ResponseMessage, AdditionalData }; errors are status codes with a ResponseMessage.
 // The landing page (POST from the cloud services dialog, GET for a reload) lists the user's jobs with
 // links back to itself whose query (exitcode=1|2|3, jobId) tells the dialog what was chosen.
-// Test hook: PUT /nest-test/health/{prefix}/{code} makes that prefix's health check answer {code}
-// (200 makes it healthy again).
+// Test hooks: PUT /nest-test/health/{prefix}/{code} makes that prefix's health check answer {code}
+// (200 makes it healthy again); PUT /nest-test/drop/true makes job calls (under /api/) close their
+// connection without an answer, /nest-test/drop/false ends that.
 using System.Collections.Concurrent;
 using Microsoft.Extensions.Primitives;
 
@@ -18,13 +19,21 @@ static class Nesting
     static readonly ConcurrentDictionary<string, Dictionary<string, Job>> users = new();
     static readonly ConcurrentDictionary<string, int> health = new();
     static int lastId;
+    static volatile bool drop;
 
     public static void Map(WebApplication app, string data)
     {
         app.MapPut("/nest-test/health/{prefix}/{code:int}", (string prefix, int code) => { health[prefix] = code; return Results.Ok(); });
+        app.MapPut("/nest-test/drop/{on:bool}", (bool on) => { drop = on; return Results.Ok(); });
         foreach (var prefix in new[] { "nest", "nest-elb" })
         {
             var g = app.MapGroup("/" + prefix);
+            g.AddEndpointFilter(async (context, next) =>
+            {
+                if (!drop || !context.HttpContext.Request.Path.Value!.Contains("/api/")) return await next(context);
+                context.HttpContext.Abort();
+                return Results.Empty;
+            });
             g.MapMethods("/", new[] { "GET", "POST" }, async (HttpRequest request) => await LandingPage(prefix, request));
             g.MapGet("/health/health-check.aspx", () =>
                 health.TryGetValue(prefix, out int code) && code != 200 ? Results.StatusCode(code) : Results.Text("OK"));

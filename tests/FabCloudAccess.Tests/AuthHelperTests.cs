@@ -45,6 +45,26 @@ namespace FabCloudAccess.Tests
         }
 
         [Fact]
+        public void ShowLoginDialog_RefusedAuthorizationRequest_IsReported()
+        {
+            string caption = null;
+            Cloud.Sta(() =>
+            {
+                var dialog = new frmSignOn(new ConsumerHelpers.Storage.DesktopStorageConsumer("unknown-key", "x"));
+                Cloud.WhileOpen(() => dialog.ShowDialog(), forms =>
+                {
+                    if (!forms.Contains(dialog) || ((System.Windows.Forms.Control)Cloud.Field(dialog, "progressBox")).Visible) return false;
+                    var box = forms.FirstOrDefault(f => f.GetType().Name == "MessageBoxForm");
+                    caption = box?.Text;
+                    box?.Close();
+                    dialog.Close();
+                    return true;
+                });
+            });
+            Assert.Equal("Sign in failed", caption);
+        }
+
+        [Fact]
         public void LogOut_ClearsTheStoredUser()
         {
             AuthHelper auth = Cloud.SignIn();
@@ -178,6 +198,22 @@ namespace FabCloudAccess.Tests
                 Load<frmClientServices>(forms, "/nest/?exitcode=2&jobId=7")));
             Assert.Equal(2, auth.GetCloudServicesExitCode(out string id));
             Assert.Equal("", id);
+        }
+
+        [Fact]
+        public void CloudServicesDialog_WithoutAJob_StillClosesThroughItsPage()
+        {
+            var auth = new AuthHelper();
+            auth.Initialise(Cloud.Dir);
+            Cloud.Sta(() => Cloud.WhileOpen(() => auth.ShowCloudServicesDialog("", ""), forms =>
+            {
+                System.Windows.Forms.Form dialog = forms.FirstOrDefault(f => f is frmClientServices);
+                if (dialog == null) return false;
+                if (Cloud.Field(dialog, "webBrowser1") == null) dialog.Close();
+                else Cloud.Loaded(dialog, Cloud.Server + "/nest/?exitcode=2");
+                return true;
+            }));
+            Assert.Equal(2, auth.GetCloudServicesExitCode(out string id));
         }
 
         [Fact]

@@ -139,7 +139,13 @@ namespace FabCloudAccess.Tests
         /// <summary>Makes the nesting stand-in's health check at /{prefix}/ answer the status.</summary>
         internal static void Health(string prefix, int status)
         {
-            var request = WebRequest.Create(Server + "/nest-test/health/" + prefix + "/" + status);
+            Hook("/nest-test/health/" + prefix + "/" + status);
+        }
+
+        /// <summary>Sets a test hook of the nesting stand-in.</summary>
+        internal static void Hook(string path)
+        {
+            var request = WebRequest.Create(Server + path);
             request.Method = "PUT";
             request.ContentLength = 0;
             request.GetResponse().Close();

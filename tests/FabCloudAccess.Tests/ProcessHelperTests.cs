@@ -22,6 +22,7 @@ namespace FabCloudAccess.Tests
         {
             Cloud.Health("nest", 200);
             Cloud.Health("nest-elb", 200);
+            Cloud.Hook("/nest-test/drop/false");
             Directory.Delete(_work, true);
         }
 
@@ -81,6 +82,23 @@ namespace FabCloudAccess.Tests
             Assert.False(_process.SubmitCloudNestJob(Path.Combine(_work, "x.nsj"), out string id, out string message));
             Assert.Equal(expected, message);
             Assert.Equal(0, _process.GetJobState("1", out message));
+            Assert.Equal(expected, message);
+        }
+
+        [Fact]
+        public void CloudNestCalls_ConnectionLostAfterTheHealthCheck_GiveTheUnavailableMessage()
+        {
+            string id = Submit(), message, expected = "The service is currently unavailable.\nPlease try again later.";
+            Cloud.Hook("/nest-test/drop/true");
+            Assert.False(_process.SubmitCloudNestJob(Path.Combine(_work, "part.nsj"), out string none, out message));
+            Assert.Equal(expected, message);
+            Assert.Equal(0, _process.GetJobState(id, out message));
+            Assert.Equal(expected, message);
+            Assert.False(_process.DownloadCloudNest(_work, id, out message));
+            Assert.Equal(expected, message);
+            Assert.False(_process.CancelCloudNest(id, out message));
+            Assert.Equal(expected, message);
+            Assert.False(_process.MarkCloudNestForDelete(id, out message));
             Assert.Equal(expected, message);
         }
 

@@ -26,10 +26,11 @@ namespace FabCloudAccess.Dialogs
 
         /// <summary>
         /// Posts the stored access token and user GUID, plus the job id and name, to the configured
-        /// "landingPage" URL. With a null or empty job id or name, nothing is built or posted.
+        /// "landingPage" URL. With a null or empty job id or name, nothing is posted.
         /// </summary>
         public frmClientServices(String jobId, String jobName)
         {
+            InitializeComponent();
             if (String.IsNullOrEmpty(jobId) || String.IsNullOrEmpty(jobName))
                 return;
 
@@ -47,7 +48,6 @@ namespace FabCloudAccess.Dialogs
             CreatePostData(lstPostValues, out postBytes, out postHeaders);
 
             // webBrowser1 exists only after InitializeComponent, so Navigate must come after it.
-            InitializeComponent();
             webBrowser1.Navigate(landingPage, "_self", postBytes, postHeaders);
         }
 

@@ -76,11 +76,13 @@ namespace FabCloudAccess.Dialogs
 
         /// <summary>
         /// Raised on the thread that started the worker, which is the UI thread when started from
-        /// Load, so progressBox is used directly.
+        /// Load, so progressBox is used directly. A failed authorization request is shown to the user.
         /// </summary>
         void _processWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
             progressBox.Hide();
+            if (e.Error != null)
+                MessageBox.Show(e.Error.Message, "Sign in failed", MessageBoxButtons.OK, MessageBoxIcon.Error);
         }
 
 

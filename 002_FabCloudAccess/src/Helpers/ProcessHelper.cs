@@ -139,11 +139,12 @@ namespace FabCloudAccess.Helpers
                     var method1 = type.GetMethod(methodname);
                     object[] parameters1 = new object[] { modelPath };
                     // The same instance receives the model path. A missing GlueIt method or an
-                    // exception inside it is swallowed, and the user sees nothing.
+                    // exception inside it is shown to the user.
                     method1.Invoke(instance, parameters1);
                 }
-                catch (System.Exception)
+                catch (System.Exception ex)
                 {
+                    MessageBox.Show((ex.InnerException ?? ex).Message, "Addin failed", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
             }
             else
@@ -197,7 +198,8 @@ namespace FabCloudAccess.Helpers
                 // Blocks the calling thread until the response headers arrive, bounded by
                 // HttpClient's default 100-second timeout. The download body is read afterwards in
                 // the try below.
-                response = _client.GetAsync(get_status_url).Result;
+                try { response = _client.GetAsync(get_status_url).Result; }
+                catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
                 if (response.StatusCode == System.Net.HttpStatusCode.OK)
                 {
                     try
@@ -216,13 +218,14 @@ namespace FabCloudAccess.Helpers
                             // previous result for the same job.
                             File.WriteAllBytes(downloadDirectory + "/" + jobId + ".nsj", bytes);
                         }
-                        // Reached only after the write succeeds. A delete or write exception skips
-                        // this line, leaving result false and returnMessage empty.
+                        // Reached only after the write succeeds. A read, delete or write exception
+                        // skips this line, leaving result false with the exception's message.
                         result = true;
                         returnMessage = "File downloaded successfully";
                     }
-                    catch (System.Exception)
+                    catch (System.Exception ex)
                     {
+                        returnMessage = ex.Message;
                     }
                 }
                 else
@@ -278,7 +281,8 @@ namespace FabCloudAccess.Helpers
             _client.DefaultRequestHeaders.Add("ads-fab-token", HttpUtility.UrlEncode(accessToken));
 
             // The PUT is sent with no body; the action is encoded in the URL path.
-            response = _client.PutAsync(get_status_url, null).Result;
+            try { response = _client.PutAsync(get_status_url, null).Result; }
+            catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
             switch (response.StatusCode)
             {
                 case System.Net.HttpStatusCode.OK:
@@ -347,7 +351,8 @@ namespace FabCloudAccess.Helpers
 
             // Deletion uses the same PUT-without-body pattern as cancel, with "/delete" at the end
             // of the path.
-            response = _client.PutAsync(get_status_url, null).Result;
+            try { response = _client.PutAsync(get_status_url, null).Result; }
+            catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
             switch (response.StatusCode)
             {
                 case System.Net.HttpStatusCode.OK:
@@ -430,7 +435,8 @@ namespace FabCloudAccess.Helpers
                     // seconds to 20 minutes. It must be set before the first request is sent on
                     // this client.
                     _client.Timeout = new TimeSpan(0, 20, 0);
-                    response = _client.PostAsync(get_status_url, content).Result;
+                    try { response = _client.PostAsync(get_status_url, content).Result; }
+                    catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
                     switch (response.StatusCode)
                     {
                         case System.Net.HttpStatusCode.OK:
@@ -504,7 +510,8 @@ namespace FabCloudAccess.Helpers
             _client.BaseAddress = uri;
             _client.DefaultRequestHeaders.Add("ads-fab-token", HttpUtility.UrlEncode(accessToken));
             
-            response = _client.GetAsync(get_status_url).Result;
+            try { response = _client.GetAsync(get_status_url).Result; }
+            catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return 0; }
             switch (response.StatusCode)
             {
                 case System.Net.HttpStatusCode.OK:
