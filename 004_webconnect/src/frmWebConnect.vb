@@ -309,7 +309,8 @@ Public Class frmWebConnect
         btnBack.Visible = False
         downLoadSearch = 0
 
-        If txtKeywords.Text = String.Empty And cmbManufacturer.Text = String.Empty Then 'Do not allow searching for nothing
+        If txtKeywords.Text = String.Empty And (cmbManufacturer.Text = String.Empty Or cmbManufacturer.Text = "<Any>") Then 'Do not allow searching for nothing
+            searchClicked = False : lblUserInfo.Visible = False : ProgressBar1.Visible = False 'No search runs, so the next click may search
             txtKeywords.Focus() : MessageBox.Show("Please Enter Search Criteria", "Info", MessageBoxButtons.OK, MessageBoxIcon.Information) : Exit Sub
         Else
             lblResultsInfo.Text = String.Empty 'Set the label to empty string prior to the search
@@ -524,6 +525,7 @@ Public Class frmWebConnect
                     Next
                 Catch ex As Exception
                     MessageBox.Show("Error Installing Package", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Return False 'Nothing was installed: the form stays open, and closing it writes the aborted status
                 Finally
                     If Directory.Exists(tempPath) Then
                         Directory.Delete(tempPath, True)
@@ -732,6 +734,7 @@ Public Class frmWebConnect
                     fileWriter.WriteEndElement()
                     fileWriter.WriteEndElement()
                 End If
+                downloadedCount += 1 'Each object in the import XML gets its own id
 
             Catch ex As Exception
                 MessageBox.Show("ErrorDownloading " & modelDescription, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -783,6 +786,8 @@ Public Class frmWebConnect
                     End If
                 Catch ex As Exception
                     MessageBox.Show("Package Creation Failed", "Failed", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Finally
+                    If Directory.Exists(tempPath) Then Directory.Delete(tempPath, True) 'Also when the save is cancelled or fails
                 End Try
             End If
 
@@ -839,7 +844,7 @@ Public Class frmWebConnect
                                 lstDocs.Add(filename)
 
                                 xmlWriter.WriteStartElement("object")
-                                xmlWriter.WriteAttributeString("id", "Download" & downloadCount)
+                                xmlWriter.WriteAttributeString("id", "Download" & downloadCount + 1)
                                 xmlWriter.WriteAttributeString("status", "Download Complete")
                                 xmlWriter.WriteAttributeString("description", System.IO.Path.GetFileNameWithoutExtension(file))
                                 xmlWriter.WriteAttributeString("level", "Level1")

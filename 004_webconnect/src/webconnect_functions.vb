@@ -1,4 +1,5 @@
 Imports System.Net
+Imports System.Security.Cryptography
 
 Public Class webconnect_functions
     Public Shared Function Download(ByVal webFilePath As String, ByVal exeWorkingDir As String, ByVal fileType As String) As Boolean
@@ -24,6 +25,8 @@ Public Class webconnect_functions
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            wc.Dispose()
         End Try
     End Function
     Public Shared Function getRegistryEntries() As ArrayList
@@ -32,10 +35,14 @@ Public Class webconnect_functions
             Dim Pword = ""
             Dim LoginInfo As New ArrayList
             Dim keyExists As Boolean
-            keyExists = My.Computer.Registry.CurrentUser.OpenSubKey("Software\LANVEDEX\Webconnect") Is Nothing
+            Using webconnectKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\LANVEDEX\Webconnect")
+                keyExists = webconnectKey Is Nothing
+            End Using
             If keyExists = False Then
                 Uanme = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
                 Pword = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", "")
+                ' The password is stored protected for the current user (see writeRegistryEntries)
+                If Pword <> "" Then Pword = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(Pword), Nothing, DataProtectionScope.CurrentUser))
 
 
                 LoginInfo.Add(Uanme)
@@ -61,7 +68,8 @@ Public Class webconnect_functions
     Public Shared Sub writeRegistryEntries(ByVal uname As String, ByVal pword As String)
         Try
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", uname)
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", pword)
+            ' The password is protected for the current user, so other accounts can't read it
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(pword), Nothing, DataProtectionScope.CurrentUser)))
 
         Catch ex As Exception
 

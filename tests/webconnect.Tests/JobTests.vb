@@ -50,6 +50,9 @@ Public Class JobTests
             u.Find(Of ComboBox)("cmbManufacturer").SelectedIndex = -1
             u.Find(Of TextBox)("txtKeywords").Text = ""
             u.Find(Of Button)("btnSearch").PerformClick()
+            Assert.False(u.Find(Of ProgressBar)("ProgressBar1").Visible)
+            u.Search("fittings")
+            Assert.Equal(2, u.Shown().Length)
         End Sub)
         Assert.Equal({"Information|Your Search Returned no Results", "Info|Please Enter Search Criteria"}, r.Messages)
     End Sub
@@ -92,6 +95,7 @@ Public Class JobTests
         Dim objects = XDocument.Load(Path.Combine(r.Dir, "import.xml")).Root.Elements("object").ToList()
         Assert.Equal({"Elbow", "Reducer", "Air handling unit", "Rectangular duct fittings"}, objects.Select(Function(o) o.@description).OrderBy(Function(d) d.Length).ThenBy(Function(d) d))
         Assert.All(objects, Sub(o) Assert.Equal("Download Complete", o.@status))
+        Assert.Equal(objects.Count, objects.Select(Function(o) o.@id).Distinct().Count())
         Dim after = Downloads()
         Assert.Equal(1, after(Rect) - If(before.ContainsKey(Rect), before(Rect), 0))
         Assert.Equal(1, after(Air) - If(before.ContainsKey(Air), before(Air), 0))
@@ -177,6 +181,7 @@ Public Class JobTests
 
         webconnect_functions.writeRegistryEntries("user1", "secret")
         Assert.Equal({"user1", "secret"}, webconnect_functions.getRegistryEntries().Cast(Of String)())
+        Assert.NotEqual("secret", Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", ""))
         Assert.Equal(0, webconnect_functions.getData().Columns.Count)
         Assert.True(webconnect_functions.IsConnectionAvailable()) ' the ConnectionCheckAddress setting names the stand-in site
     End Sub

@@ -28,7 +28,7 @@ Public Class RuleTests
         Assert.All(files, Sub(f) Assert.True(File.Exists(Path.Combine(dir, f))))
         Assert.False(Directory.Exists(Path.Combine(dir, "TempIEZ")))
         Dim objects = XDocument.Load(Path.Combine(dir, "import.xml")).Root.Elements("object").OrderBy(Function(o) o.@description).ToList()
-        Assert.Equal({"Bend|Duct/Round|Download1", "Cap|Caps|Download0"}.OrderBy(Function(s) s), objects.Select(Function(o) o.@description & "|" & o.@path & "|" & o.@id).OrderBy(Function(s) s))
+        Assert.Equal({"Bend|Duct/Round|Download2", "Cap|Caps|Download1"}.OrderBy(Function(s) s), objects.Select(Function(o) o.@description & "|" & o.@path & "|" & o.@id).OrderBy(Function(s) s))
         Dim bend = objects(0).Elements("file").ToList()
         Assert.Equal({"object|Bend.ITM", "image|orig.png", "produpdate|"}, bend.Select(Function(f) f.@type & "|" & f.@originalfilename))
         Assert.Equal({files.First(Function(f) bend(0).Value = f), "m.png", "prod.txt"}, bend.Select(Function(f) f.Value))
