@@ -210,7 +210,7 @@ namespace FabCloudAccess.Tests
                 System.Windows.Forms.Form dialog = forms.FirstOrDefault(f => f is frmClientServices);
                 if (dialog == null) return false;
                 if (Cloud.Field(dialog, "webBrowser1") == null) dialog.Close();
-                else Cloud.Loaded(dialog, Cloud.Server + "/nest/?exitcode=2");
+                else Load<frmClientServices>(forms, "/nest/?exitcode=2");
                 return true;
             }));
             Assert.Equal(2, auth.GetCloudServicesExitCode(out string id));

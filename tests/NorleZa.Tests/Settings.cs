@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using ConsumerHelpers.Config;
 using ConsumerHelpers.Utils;
-using Microsoft.Win32;
 using NorleZa.JALRANIXHelpers;
 using NorleZa.RegistryHelpers;
 using Xunit;
@@ -27,7 +26,6 @@ namespace NorleZa.Tests
         /// <summary>Stores the pair where the sign-in dialog leaves it.</summary>
         internal static void StoreSignIn(string token, string secret)
         {
-            Registry.CurrentUser.CreateSubKey(RegistryConstants.FABRICATION_CLOUD_KEY).Close();
             RegistryTokenMangerHelper.UpdateRegKey(RegistryConstants.FABRICATION_CLOUD_KEY, RegistryConstants.ACCESS_TOKEN, token);
             RegistryTokenMangerHelper.UpdateRegKey(RegistryConstants.FABRICATION_CLOUD_KEY, RegistryConstants.SECRET, secret);
         }
