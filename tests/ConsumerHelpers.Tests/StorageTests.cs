@@ -67,6 +67,9 @@ namespace ConsumerHelpers.Tests
             Assert.Equal("renamed.txt", headers["x-ads-name"]);
             c.DeleteFile(Token, folder, posted.id);
             Assert.Null(c.List(Token, folder).Response.Files);
+
+            Assert.Throws<FileNotFoundException>(() => c.PostFile(Token, Path.Combine(Path.GetTempPath(), "no-such-local-file.txt"), folder, null));
+            Assert.Null(c.List(Token, folder).Response.Files);
         }
 
         [Fact]

@@ -633,11 +633,13 @@ namespace ConsumerHelpers.Storage
                 // The content type is derived from the file name alone, not from the file's
                 // contents.
                 req.ContentType = RestClientHelper.GetContentType(Path.GetFileName(fileName));
-                using (Stream stream = req.GetRequestStream())
                 // fileName is opened as a local path here, so it must exist on this machine and be
                 // readable.
+                // It is opened first, and a failed read leaves the request stream open:
+                // closing it would finish the body, and the service would store a partial file.
                 using (FileStream fileStream = new FileStream(fileName, FileMode.Open, FileAccess.Read))
                 {
+                    Stream stream = req.GetRequestStream();
                     byte[] bytes = new byte[4096];
                     int numBytes = 0;
                     while ((numBytes = fileStream.Read(bytes, 0, bytes.Length)) != 0)
