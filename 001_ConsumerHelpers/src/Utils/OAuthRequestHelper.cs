@@ -13,8 +13,8 @@ namespace ConsumerHelpers.Utils {
         /// </summary>
         public static Uri RefreshTokenRequest(String consumerKey, String consumerSecret, String sessionHandle, String expiredAccessToken, String tokenSecret, String accessUri) {
             string version = "1.0";
-            string header;
-            string inner;
+            string normalizedRequestParams;
+            string normalizedUrl;
             string httpMethod = "GET";
             string postData = string.Empty;
 
@@ -39,10 +39,10 @@ namespace ConsumerHelpers.Utils {
                                 OAuthUtil.SignatureTypes.HMACSHA1,
                                 version,
                                 postData,
-                                out  inner,
-                                out   header);
+                                out  normalizedUrl,
+                                out   normalizedRequestParams);
             // The signed query is rebuilt from the header parameters and the signature.
-            testUri = new Uri(accessUri + "?" + header + "&oauth_signature=" + UrlUtils.UrlEncode(signature));
+            testUri = new Uri(accessUri + "?" + normalizedRequestParams + "&oauth_signature=" + UrlUtils.UrlEncode(signature));
 
             return testUri;
         }
@@ -55,8 +55,8 @@ namespace ConsumerHelpers.Utils {
             bool revokeSuccess = false;
 
             string version = "1.0";
-            string header;
-            string inner;
+            string normalizedRequestParams;
+            string normalizedUrl;
             string httpMethod = "GET";
             string postData = String.Empty;
 
@@ -80,10 +80,10 @@ namespace ConsumerHelpers.Utils {
                                 OAuthUtil.SignatureTypes.HMACSHA1,
                                 version,
                                 postData,
-                                out  inner,
-                                out   header));
+                                out  normalizedUrl,
+                                out   normalizedRequestParams));
             // Only the header parameters and signature go into the final query.
-            webUri = new Uri(accessUri + "?" + header + "&oauth_signature=" + signature);
+            webUri = new Uri(accessUri + "?" + normalizedRequestParams + "&oauth_signature=" + signature);
             HttpWebRequest webRequest = (HttpWebRequest)HttpWebRequest.Create(webUri);
             webRequest.Method = httpMethod;
 
