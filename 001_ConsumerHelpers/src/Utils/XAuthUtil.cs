@@ -50,16 +50,16 @@ namespace ConsumerHelpers.Utils
 				HttpWebRequest webrequest = (HttpWebRequest)HttpWebRequest.Create(url);
 				webrequest.Method = httpMethod;
 				
-				string x = GetResponse( webrequest );
+				string responseBody = GetResponse( webrequest );
 								
-                int sec_indx = x.IndexOf("&oauth_token_secret=");
+                int sec_indx = responseBody.IndexOf("&oauth_token_secret=");
                 int token_len = ("oauth_token=").Length;
                 int secret_startIndex = sec_indx + ("&oauth_token_secret=").Length;
-                int secret_endIndex = x.IndexOf('&', secret_startIndex);
-                if (secret_endIndex == -1) { secret_endIndex = x.Length; }
+                int secret_endIndex = responseBody.IndexOf('&', secret_startIndex);
+                if (secret_endIndex == -1) { secret_endIndex = responseBody.Length; }
                 
-				accessToken = x.Substring(token_len, sec_indx - token_len);
-				tokenSecret = x.Substring(secret_startIndex, secret_endIndex - secret_startIndex);
+				accessToken = responseBody.Substring(token_len, sec_indx - token_len);
+				tokenSecret = responseBody.Substring(secret_startIndex, secret_endIndex - secret_startIndex);
 				
                 success = true;
 			}
