@@ -254,9 +254,9 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(accessToken))
                 throw new ArgumentException("accessToken");
 
-            string puturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, null);
+            string posturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, null);
 
-            return StorageRestClient.PostFile(_consumer, puturl, accessToken, files);
+            return StorageRestClient.PostFile(_consumer, posturl, accessToken, files);
         }
 
         /// <summary>
@@ -271,9 +271,9 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(accessToken))
                 throw new ArgumentException("accessToken");
 
-            string puturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, null);
+            string posturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, null);
 
-            return StorageRestClient.PostFile(_consumer, puturl, accessToken, localFiles);
+            return StorageRestClient.PostFile(_consumer, posturl, accessToken, localFiles);
         }
 
         /// <summary>
@@ -289,8 +289,8 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(accessToken))
                 throw new ArgumentException("accessToken");
 
-            string puturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, null);
-            return StorageRestClient.PostFile(_consumer, puturl, accessToken, fileName, metadata);
+            string posturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, null);
+            return StorageRestClient.PostFile(_consumer, posturl, accessToken, fileName, metadata);
         }
 
         public StorageResponse PostFile2Legged(string folderId, string userId, string[] files)
@@ -353,9 +353,9 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(accessToken))
                 throw new ArgumentException("accessToken");
 
-            string puturl = RestClientHelper.GetStoredItemUrl(StoredItemType.Folder, UserId, ServiceId, folderId, null);
+            string listurl = RestClientHelper.GetStoredItemUrl(StoredItemType.Folder, UserId, ServiceId, folderId, null);
 
-            return StorageRestClient.List(_consumer, puturl.ToString(), accessToken, format, filter, count, startIndex, sortBy, sortOrder);
+            return StorageRestClient.List(_consumer, listurl.ToString(), accessToken, format, filter, count, startIndex, sortBy, sortOrder);
         }
 
 
@@ -410,8 +410,8 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(folderId))
                 throw new ArgumentException("folderId");
 
-            string geturl = RestClientHelper.GetStoredItemUrl(StoredItemType.Folder, UserId, ServiceId, folderId);
-            return StorageRestClient.DeleteFolder(_consumer, geturl, accessToken);
+            string deleteurl = RestClientHelper.GetStoredItemUrl(StoredItemType.Folder, UserId, ServiceId, folderId);
+            return StorageRestClient.DeleteFolder(_consumer, deleteurl, accessToken);
         }
 
         #endregion
@@ -455,8 +455,8 @@ namespace ConsumerHelpers.Storage
                 throw new ArgumentException("categoryId");
 
 
-            string createurl = RestClientHelper.GetStoredItemUrl(StoredItemType.Category, UserId, ServiceId, "@root", null, ConsumerConstants.DEFAULT_RESPONSE_FORMAT, categoryId);
-            return StorageRestClient.PutCategory(_consumer, createurl, accessToken, categoryName, parentCategoryId);
+            string updateurl = RestClientHelper.GetStoredItemUrl(StoredItemType.Category, UserId, ServiceId, "@root", null, ConsumerConstants.DEFAULT_RESPONSE_FORMAT, categoryId);
+            return StorageRestClient.PutCategory(_consumer, updateurl, accessToken, categoryName, parentCategoryId);
         }
 
         /// <summary>
@@ -472,8 +472,8 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(categoryId))
                 throw new ArgumentException("categoryId");
 
-            string geturl = RestClientHelper.GetStoredItemUrl(StoredItemType.Category, UserId, ServiceId, "@root", null, ConsumerConstants.DEFAULT_RESPONSE_FORMAT, categoryId);
-            return StorageRestClient.DeleteCategory(_consumer, geturl, accessToken);
+            string deleteurl = RestClientHelper.GetStoredItemUrl(StoredItemType.Category, UserId, ServiceId, "@root", null, ConsumerConstants.DEFAULT_RESPONSE_FORMAT, categoryId);
+            return StorageRestClient.DeleteCategory(_consumer, deleteurl, accessToken);
         }
 
         /// <summary>
@@ -511,8 +511,8 @@ namespace ConsumerHelpers.Storage
             if (string.IsNullOrEmpty(accessToken))
                 throw new ArgumentException("accessToken");
 
-            string fileShareTokenUrl = RestClientHelper.GetUsageUrl(UserId, ServiceId, format);
-            return StorageRestClient.GetQuota(_consumer, fileShareTokenUrl, accessToken, format);
+            string usageUrl = RestClientHelper.GetUsageUrl(UserId, ServiceId, format);
+            return StorageRestClient.GetQuota(_consumer, usageUrl, accessToken, format);
         }
 
         #endregion
