@@ -591,7 +591,7 @@ namespace ConsumerHelpers.Storage
         {
             // An empty or null fileName sets this flag, and then the POST is sent with headers
             // only and no body.
-            bool fileNameIsUrl = false;
+            bool noLocalFile = false;
             if (consumer == null)
             {
                 throw new ArgumentException("consumer");
@@ -602,7 +602,7 @@ namespace ConsumerHelpers.Storage
             }
             if (String.IsNullOrEmpty(fileName))
             {
-                fileNameIsUrl = true;
+                noLocalFile = true;
             }
             if (String.IsNullOrEmpty(url))
             {
@@ -623,7 +623,7 @@ namespace ConsumerHelpers.Storage
             // cannot have a body.
             req.Method = "POST";
 
-            if (!fileNameIsUrl)
+            if (!noLocalFile)
             {
                 // Chunked transfer lets the file be streamed without knowing its length in
                 // advance. The file is copied 4096 bytes at a time instead of being loaded whole.
