@@ -103,10 +103,8 @@ namespace ConsumerHelpers.Storage
         /// <returns></returns>
         public string getTokenSecret(string accessToken)
         {
-            string tokenSecret = string.Empty;
             // Looks up the secret for the given token in the registry token manager.
-            tokenSecret = _tokenManager.GetTokenSecret(accessToken);
-            return tokenSecret;
+            return _tokenManager.GetTokenSecret(accessToken);
         }
 
         /// <summary>
@@ -115,9 +113,7 @@ namespace ConsumerHelpers.Storage
         /// <returns></returns>
         public string getToken()
         {
-            string token = string.Empty;
-            token = _tokenManager.GetToken();
-            return token;
+            return _tokenManager.GetToken();
         }
     }
 }

@@ -43,8 +43,7 @@ namespace ConsumerHelpers.Storage
             // underlying connection is always released.
             try
             {
-                byte[] data = RestClientHelper.ReadResponseStream(stream);
-                return data;
+                return RestClientHelper.ReadResponseStream(stream);
             }
             finally
             {
@@ -110,8 +109,7 @@ namespace ConsumerHelpers.Storage
             Stream stream = GetFileStream2LeggedOAuth(consumerKey, consumerSecret, serviceId, userId, folderId, fileId, out headers);
             try
             {
-                byte[] data = RestClientHelper.ReadResponseStream(stream);
-                return data;
+                return RestClientHelper.ReadResponseStream(stream);
             }
             finally
             {

@@ -187,7 +187,6 @@ namespace ConsumerHelpers.Storage
 
            WebHeaderCollection headers = null;
 
-            string geturl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, userId, ServiceId, folderId, fileId);
             return StorageRestClient.GetFile2LeggedOAuth(_consumerKey_2Legged, _consumerSecret_2Legged, ServiceId, userId, folderId, fileId, out headers);
         }
 
@@ -215,8 +214,6 @@ namespace ConsumerHelpers.Storage
                 throw new ArgumentException("folderId");
             if (string.IsNullOrEmpty(fileId))
                 throw new ArgumentException("fileId");
-
-            string deleteurl = RestClientHelper.GetStoredItemUrl(StoredItemType.File, UserId, ServiceId, folderId, fileId);
 
             return StorageRestClient.DeleteFile2LeggedOAuth(_consumerKey_2Legged, _consumerSecret_2Legged, ServiceId, userId, folderId, fileId);
         }
@@ -355,7 +352,7 @@ namespace ConsumerHelpers.Storage
 
             string listurl = RestClientHelper.GetStoredItemUrl(StoredItemType.Folder, UserId, ServiceId, folderId, null);
 
-            return StorageRestClient.List(_consumer, listurl.ToString(), accessToken, format, filter, count, startIndex, sortBy, sortOrder);
+            return StorageRestClient.List(_consumer, listurl, accessToken, format, filter, count, startIndex, sortBy, sortOrder);
         }
 
 

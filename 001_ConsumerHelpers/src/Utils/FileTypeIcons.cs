@@ -34,8 +34,7 @@ namespace ConsumerHelpers.Utils
             string fileExtension =
                 fileNameWithExtension.Substring(fileNameWithExtension.LastIndexOf('.') + 1);
 
-            string pathToIcon = _GetPathToIcon(fileExtension.ToLower(), iconType);
-            return pathToIcon;
+            return _GetPathToIcon(fileExtension.ToLower(), iconType);
         }
 
         public static string GetUrlForFileTypeIcon(

@@ -18,8 +18,6 @@ namespace ConsumerHelpers.Utils {
             string httpMethod = "GET";
             string postData = string.Empty;
 
-            Uri testUri = null;
-
             string timeStamp = OAuthUtil.GenerateTimeStamp();
             string nonce = OAuthUtil.GenerateNonce();
 
@@ -42,9 +40,7 @@ namespace ConsumerHelpers.Utils {
                                 out  normalizedUrl,
                                 out   normalizedRequestParams);
             // The signed query is rebuilt from the header parameters and the signature.
-            testUri = new Uri(accessUri + "?" + normalizedRequestParams + "&oauth_signature=" + UrlUtils.UrlEncode(signature));
-
-            return testUri;
+            return new Uri(accessUri + "?" + normalizedRequestParams + "&oauth_signature=" + UrlUtils.UrlEncode(signature));
         }
 
         /// <summary>
