@@ -18,7 +18,7 @@ namespace ConsumerHelpers.OpenId.Extensions
         /// <summary>
         /// The empty array means no extra type URIs are taken as aliases.
         /// </summary>
-        public RegisterRequest() : base(new Version(1, 0), RegisterRequestFactory.CustomExtensionTypeUri, new string[0])
+        public RegisterRequest() : base(RegisterRequestFactory.Version, RegisterRequestFactory.CustomExtensionTypeUri, new string[0])
         {
         }
 
