@@ -55,12 +55,12 @@ namespace ConsumerHelpers
 
         //Category Attributes
         public const string X_ADS_PARENTCATEGORYID = "x-ads-parent-categoryid";
+        public const string X_ADS_PATH = "x-ads-path";
+        public const string X_ADS_COUNT = "x-ads-count";
         /// <summary>
         /// X_ADS_PARENTCATEGORYID and X_ADS_PARENT_CATEGORYID hold the same text, so either name
         /// gives the same header.
         /// </summary>
-        public const string X_ADS_PATH = "x-ads-path";
-        public const string X_ADS_COUNT = "x-ads-count";
         public const string X_ADS_PARENT_CATEGORYID = "x-ads-parent-categoryid";
 
         public const string X_ADS_SHAREDBY_USER_FIRSTNAME = "x-ads-sharedby-user-firstname";
