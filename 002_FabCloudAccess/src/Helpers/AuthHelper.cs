@@ -495,17 +495,17 @@ namespace FabCloudAccess.Helpers
                 //Validate we have headers
                 if(!string.IsNullOrEmpty(oauthHeader))
                 {
-                    HttpStatusCode updateResults;
+                    HttpStatusCode statusCode;
 
-                    string strJSONToken = client.Get(urlUserServiceAuth.ToString(), "json", out updateResults);
+                    string strJSONResult = client.Get(urlUserServiceAuth.ToString(), "json", out statusCode);
                     //Check call succeeded. Exceptions being thrown will crash Acme...
-                    if(updateResults == HttpStatusCode.OK)
+                    if(statusCode == HttpStatusCode.OK)
                     {
                         //Create json parser
                         try
                         {
                             cloudAuth =
-                                JsonConvert.DeserializeObject<CloudAuth>(strJSONToken,
+                                JsonConvert.DeserializeObject<CloudAuth>(strJSONResult,
                                                                          new JsonSerializerSettings
                                                                              {
                                                                                  NullValueHandling = NullValueHandling.Ignore
@@ -558,11 +558,11 @@ namespace FabCloudAccess.Helpers
                 //Validate we have headers
                 if (!string.IsNullOrEmpty(oauthHeader))
                 {
-                    HttpStatusCode updateResults;
+                    HttpStatusCode statusCode;
 
-                    string dataResult = client.Get(urlUserServices.ToString(), "", out updateResults);
+                    string dataResult = client.Get(urlUserServices.ToString(), "", out statusCode);
                     //Check call succeeded. Exceptions being thrown will crash Acme...
-                    if (updateResults == HttpStatusCode.OK)
+                    if (statusCode == HttpStatusCode.OK)
                     {
                         //Create json parser
                         try
@@ -618,11 +618,11 @@ namespace FabCloudAccess.Helpers
                 //Validate we have headers
                 if (!string.IsNullOrEmpty(oauthHeader))
                 {
-                    HttpStatusCode updateResults;
+                    HttpStatusCode statusCode;
 
-                    string strJSONResult = client.Get(urlUserServices.ToString(), "json", out updateResults);
+                    string strJSONResult = client.Get(urlUserServices.ToString(), "json", out statusCode);
                     //Check call succeeded. Exceptions being thrown will crash Acme...
-                    if (updateResults == HttpStatusCode.OK)
+                    if (statusCode == HttpStatusCode.OK)
                     {
                         //Create json parser
                         try
@@ -673,7 +673,7 @@ namespace FabCloudAccess.Helpers
         /// <returns>Found or not found</returns>
         private ServiceEntitlement FindServiceEntitlement(string serviceName)
         {
-            ServiceEntitlement fountServiceEntitlemment = null;
+            ServiceEntitlement foundServiceEntitlement = null;
             // The contracts are fetched lazily, once per successful load. They are not refreshed
             // after a sign-in or sign-out unless GetContractEntitlements is called again.
             if (_cloudContracts == null)
@@ -692,11 +692,11 @@ namespace FabCloudAccess.Helpers
                 // Stored names may carry a colon-separated prefix, and only the part after the
                 // last colon is compared. The stored part is not lower-cased, so it must already
                 // be lower case to match. The first match over all contracts wins.
-                fountServiceEntitlemment = serviceEntitlements.Find(e => ParseServiceName(e.ServiceName) == serviceName.ToLower().Trim());
-                if (fountServiceEntitlemment != null) break;
+                foundServiceEntitlement = serviceEntitlements.Find(e => ParseServiceName(e.ServiceName) == serviceName.ToLower().Trim());
+                if (foundServiceEntitlement != null) break;
             }
 
-            return fountServiceEntitlemment;
+            return foundServiceEntitlement;
         }
 
         private string ParseServiceName(string serviceName)
