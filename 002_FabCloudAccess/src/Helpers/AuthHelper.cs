@@ -400,7 +400,6 @@ namespace FabCloudAccess.Helpers
         public bool InvalidateToken()
         {
             bool tokenInvalidated = false;
-            string tokenSecret = string.Empty;
             string oauthHeader = string.Empty;
 
             //Get url to invalidate the token.
@@ -653,7 +652,6 @@ namespace FabCloudAccess.Helpers
         private bool UserHasServiceEntitlement(string serviceName)
         {
             bool isEntitled = false;
-            string oauthHeader = string.Empty;
 
             if (!string.IsNullOrEmpty(serviceName))
             {
