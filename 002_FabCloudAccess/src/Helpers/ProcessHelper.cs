@@ -87,10 +87,10 @@ namespace FabCloudAccess.Helpers
                     // the last one sets assemblyName.
                     foreach (XElement item in addins)
                     {
-                        XElement fClassName = item.Descendants("FullClassName").FirstOrDefault();
-                        if (fClassName != null)
+                        XElement fullClassName = item.Descendants("FullClassName").FirstOrDefault();
+                        if (fullClassName != null)
                         {
-                            if (fClassName.Value == addinType)
+                            if (fullClassName.Value == addinType)
                             {
                                 // A matching entry without an Assembly element throws here. The
                                 // empty catch below absorbs it and stops the scan, so later
@@ -136,11 +136,11 @@ namespace FabCloudAccess.Helpers
                                                               RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "Secret") };
                         method.Invoke(instance, parameters);
                     }
-                    var method1 = type.GetMethod(methodname);
-                    object[] parameters1 = new object[] { modelPath };
+                    var glueItMethod = type.GetMethod(methodname);
+                    object[] glueItParameters = new object[] { modelPath };
                     // The same instance receives the model path. A missing GlueIt method or an
                     // exception inside it is shown to the user.
-                    method1.Invoke(instance, parameters1);
+                    glueItMethod.Invoke(instance, glueItParameters);
                 }
                 catch (System.Exception ex)
                 {
@@ -186,7 +186,7 @@ namespace FabCloudAccess.Helpers
             {
                 string usersGuid = RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "UserGUID");
                 string accessToken = RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "AccessToken");
-                string get_status_url = @"api/v1/user/" + usersGuid + "/job/" + jobId + @"/download";
+                string requestUrl = @"api/v1/user/" + usersGuid + "/job/" + jobId + @"/download";
                 HttpClient _client = new HttpClient();
                 HttpResponseMessage response = null;
                 Uri uri = new Uri(endPoint);
@@ -198,7 +198,7 @@ namespace FabCloudAccess.Helpers
                 // Blocks the calling thread until the response headers arrive, bounded by
                 // HttpClient's default 100-second timeout. The download body is read afterwards in
                 // the try below.
-                try { response = _client.GetAsync(get_status_url).Result; }
+                try { response = _client.GetAsync(requestUrl).Result; }
                 catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
                 if (response.StatusCode == System.Net.HttpStatusCode.OK)
                 {
@@ -232,10 +232,10 @@ namespace FabCloudAccess.Helpers
                 {
                     try
                     {
-                        CloudNestResponse cloudMessage1 = ParseResponseMessage(response);
-                        if (cloudMessage1 != null)
+                        CloudNestResponse cloudMessage = ParseResponseMessage(response);
+                        if (cloudMessage != null)
                         {
-                            returnMessage = cloudMessage1.ResponseMessage;
+                            returnMessage = cloudMessage.ResponseMessage;
                         }
                         // Falls back to a status-based message when the server body had no text of
                         // its own.
@@ -272,7 +272,7 @@ namespace FabCloudAccess.Helpers
 
             string usersGuid = RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "UserGUID");
             string accessToken = RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "AccessToken");
-            string get_status_url = @"api/v1/user/" + usersGuid + "/job/" + jobId + @"/cancel";
+            string requestUrl = @"api/v1/user/" + usersGuid + "/job/" + jobId + @"/cancel";
             HttpClient _client = new HttpClient();
             HttpResponseMessage response = null;
             Uri uri = new Uri(endPoint);
@@ -281,7 +281,7 @@ namespace FabCloudAccess.Helpers
             _client.DefaultRequestHeaders.Add("ads-fab-token", HttpUtility.UrlEncode(accessToken));
 
             // The PUT is sent with no body; the action is encoded in the URL path.
-            try { response = _client.PutAsync(get_status_url, null).Result; }
+            try { response = _client.PutAsync(requestUrl, null).Result; }
             catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
             switch (response.StatusCode)
             {
@@ -341,7 +341,7 @@ namespace FabCloudAccess.Helpers
 
             string usersGuid = RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "UserGUID");
             string accessToken = RegistryTokenMangerHelper.GetRegKeyValue(@"Software\Autodesk\Fabrication\Cloud Services", "AccessToken");
-            string get_status_url = @"api/v1/user/" + usersGuid + "/job/" + jobId + @"/delete";
+            string requestUrl = @"api/v1/user/" + usersGuid + "/job/" + jobId + @"/delete";
             HttpClient _client = new HttpClient();
             HttpResponseMessage response = null;
             Uri uri = new Uri(endPoint);
@@ -351,7 +351,7 @@ namespace FabCloudAccess.Helpers
 
             // Deletion uses the same PUT-without-body pattern as cancel, with "/delete" at the end
             // of the path.
-            try { response = _client.PutAsync(get_status_url, null).Result; }
+            try { response = _client.PutAsync(requestUrl, null).Result; }
             catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
             switch (response.StatusCode)
             {
@@ -420,7 +420,7 @@ namespace FabCloudAccess.Helpers
 
                     // Jobs are created by POSTing to the user's jobs collection. The new id comes
                     // back in AdditionalData.
-                    string get_status_url = @"api/v1/user/" + usersGuid + "/jobs";
+                    string requestUrl = @"api/v1/user/" + usersGuid + "/jobs";
                     HttpClient _client = new HttpClient();
                     HttpResponseMessage response = null;
                     Uri uri = new Uri(endPoint);
@@ -435,7 +435,7 @@ namespace FabCloudAccess.Helpers
                     // seconds to 20 minutes. It must be set before the first request is sent on
                     // this client.
                     _client.Timeout = new TimeSpan(0, 20, 0);
-                    try { response = _client.PostAsync(get_status_url, content).Result; }
+                    try { response = _client.PostAsync(requestUrl, content).Result; }
                     catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return false; }
                     switch (response.StatusCode)
                     {
@@ -502,7 +502,7 @@ namespace FabCloudAccess.Helpers
             
             // The job id is inserted into the path without escaping, so it must not contain
             // characters that change the URL's meaning.
-            string get_status_url = @"api/v1/user/" + usersGuid + "/job/"+jobId + @"/state";
+            string requestUrl = @"api/v1/user/" + usersGuid + "/job/"+jobId + @"/state";
             HttpClient _client = new HttpClient();
             HttpResponseMessage response = null;
             Uri uri = new Uri(endPoint);
@@ -510,7 +510,7 @@ namespace FabCloudAccess.Helpers
             _client.BaseAddress = uri;
             _client.DefaultRequestHeaders.Add("ads-fab-token", HttpUtility.UrlEncode(accessToken));
             
-            try { response = _client.GetAsync(get_status_url).Result; }
+            try { response = _client.GetAsync(requestUrl).Result; }
             catch (System.Exception) { returnMessage = ProcessGenericHttpCodes(System.Net.HttpStatusCode.NotFound); return 0; }
             switch (response.StatusCode)
             {
