@@ -640,7 +640,7 @@ namespace FabCloudAccess.Helpers
                 // .Result blocks until the whole body is read. A body that is not valid JSON, or
                 // any read failure, is swallowed and gives null. An empty body also deserializes
                 // to null, so callers must treat null as "no server message".
-                string responseString = response.Content.ReadAsStringAsync().Result.ToString();
+                string responseString = response.Content.ReadAsStringAsync().Result;
                 cloudMessage = Newtonsoft.Json.JsonConvert.DeserializeObject<CloudNestResponse>(responseString);
             }
             catch (System.Exception)
