@@ -56,7 +56,7 @@ namespace FabCloudAccess.Dialogs
         /// example, {a:"1", b:"2"} gives "a=1&amp;b=2". An empty dictionary gives a zero-length
         /// body. The header is always set.
         /// </summary>
-        public void CreatePostData(Dictionary<String, String> lstPostVaues, out byte[] postBytes, out String headers)
+        public void CreatePostData(Dictionary<String, String> lstPostValues, out byte[] postBytes, out String headers)
         {
             String postText = String.Empty;
             String key = String.Empty;
@@ -65,17 +65,17 @@ namespace FabCloudAccess.Dialogs
             //"Content Type" has to be passed as an parameter to "Navigate" and it has to be url encoded.
             //One of the way to get around it is to set the Content type in the header.
             headers = "Content-Type: application/x-www-form-urlencoded";
-            if (lstPostVaues.Count > 0)
+            if (lstPostValues.Count > 0)
             {
                 int count = 0;
-                foreach (KeyValuePair<String, String> lstPostItem in lstPostVaues)
+                foreach (KeyValuePair<String, String> postItem in lstPostValues)
                 {
-                    key = lstPostItem.Key;
-                    value = lstPostItem.Value;
+                    key = postItem.Key;
+                    value = postItem.Value;
                     postText += key + "=" + value;
                     count++;
                     // Counting keeps a trailing "&" off the last pair.
-                    if (count != lstPostVaues.Count)
+                    if (count != lstPostValues.Count)
                     {
                         postText += "&";
                     }
