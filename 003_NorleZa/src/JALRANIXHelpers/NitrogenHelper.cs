@@ -226,13 +226,13 @@ namespace NorleZa.JALRANIXHelpers
         }
        
         /// <summary>
-        /// Gets the folderExtension and file objects that exist in the parentFolder argument.  All folderExtension and file object
+        /// Gets the folder and file objects that exist in the parentFolder argument.  All folder and file object
         /// properties are stored (enables other fuctions to retrieve individual object properties) and a response handle is provided to 
         /// enable the consumer to retrieve multiple responses at the same time.
         /// </summary>
-        /// <param name="parentFolderId">GUID referencing the folderExtension to retriev children from</param>
+        /// <param name="parentFolderId">GUID referencing the folder to retriev children from</param>
         /// <param name="fileCount">Number of file objects in the retrieved list</param>
-        /// <param name="folderCount">Number of folderExtension objects in the retrieved folderExtension list</param>
+        /// <param name="folderCount">Number of folder objects in the retrieved folder list</param>
         /// <param name="responseHandle">Used to reference the retrieved storage response items</param>
         public void GetStorageObjects([MarshalAs(UnmanagedType.LPWStr)] string parentFolderId, out int fileCount, out int folderCount, out int responseHandle)
         {
@@ -319,9 +319,9 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Gets the detail relationshipGUIDs telted to the file referenced by the guid arguments.
+        /// Gets the details related to the file referenced by the guid arguments.
         /// </summary>
-        /// <param name="parentFolderId">GUID referencing the folderExtension to query</param>
+        /// <param name="parentFolderId">GUID referencing the folder to query</param>
         /// <param name="objectId">GUID referencing the file</param>
         /// <param name="fileName">Filename</param>
         /// <param name="size">File size</param>
@@ -793,7 +793,7 @@ namespace NorleZa.JALRANIXHelpers
         /// <summary>
         /// Downloads the given file.
         /// </summary>
-        /// <param name="folderId">The GUID referencing the folderExtension containing the file to download.</param>
+        /// <param name="folderId">The GUID referencing the folder containing the file to download.</param>
         /// <param name="fileId">The GUID referencing the file to download</param>
         /// <returns>Byte array containing the downloaded file</returns>
         [ComVisible(false)]
@@ -820,7 +820,7 @@ namespace NorleZa.JALRANIXHelpers
         /// <summary>
         /// Downloads the given file.
         /// </summary>
-        /// <param name="folderId">The GUID referencing the folderExtension containing the file to download.</param>
+        /// <param name="folderId">The GUID referencing the folder containing the file to download.</param>
         /// <param name="fileId">The GUID referencing the file to download</param>
         /// <returns>Byte array containing the downloaded file</returns>
         [ComVisible(true)]
@@ -832,11 +832,11 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Creates a folderExtension OD node in Nitrogen.
+        /// Creates a folder OD node in Nitrogen.
         /// </summary>
-        /// <param name="folderName">Name of the new folderExtension</param>
-        /// <param name="parentFolderId">GUID referencing the parent folderExtension wherer the new folderExtension will be created</param>
-        /// <param name="folderId">GUID of the newly created folderExtension.</param>
+        /// <param name="folderName">Name of the new folder</param>
+        /// <param name="parentFolderId">GUID referencing the parent folder wherer the new folder will be created</param>
+        /// <param name="folderId">GUID of the newly created folder.</param>
         /// <returns>Indicator if the call succeeded</returns>
         [ComVisible(true)]
         public bool CreateFolder([MarshalAs(UnmanagedType.LPWStr)] string folderName, [MarshalAs(UnmanagedType.LPWStr)] string parentFolderId, out string folderId)
@@ -847,7 +847,7 @@ namespace NorleZa.JALRANIXHelpers
 
             if (response.Response.Folders.Count() == 1)
             {
-                // get GUID of newly created folderExtension
+                // get GUID of newly created folder
                 folderId = response.Response.Folders[0].id;
                 return true;
             }
@@ -858,7 +858,7 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Deletes the folderExtension specified by the folderExtension GUID. Note, pre-condition for the call is that the folderExtension does not 
+        /// Deletes the folder specified by the folder GUID. Note, pre-condition for the call is that the folder does not 
         /// contain any folders or files, i.e. it needs to be depopulated first.
         /// </summary>
         /// <param name="folderId">Folder to delete GUID</param>
@@ -889,7 +889,7 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Returns a list of folder items - kind of folderExtension listing
+        /// Returns a list of folder items - kind of folder listing
         /// </summary>
         /// <param name="response">storage response</param>
         /// <returns>Folder list</returns>
@@ -1058,7 +1058,7 @@ namespace NorleZa.JALRANIXHelpers
         /// <summary>
         /// Determines if the file or folder ID passed in as the argument "objectId" exists in the storage response referenced by "id"
         /// </summary>
-        /// <param name="parentFolderId">The parent folderExtension ID to search</param>
+        /// <param name="parentFolderId">The parent folder ID to search</param>
         /// <param name="objectId">Folder name</param>
         /// <param name="created">Creation date</param>
         /// <param name="modified">Modified date</param>
@@ -1145,7 +1145,7 @@ namespace NorleZa.JALRANIXHelpers
         /// <summary>
         /// Deletes the file specified by the GUID fileId. 
         /// </summary>
-        /// <param name="folderId">Parent folderExtension of the file to delete GUID</param>
+        /// <param name="folderId">Parent folder of the file to delete GUID</param>
         /// <param name="fileId">File to delete GUID</param>
         /// <returns>Indicator if the operation succeeded</returns>
         [ComVisible(false)]
@@ -1170,7 +1170,7 @@ namespace NorleZa.JALRANIXHelpers
         /// Deletes the file specified by the GUID fileId. 
         /// </summary>
         /// <param name="fileId">File to delete GUID</param>
-        /// <param name="folderId">Parent folderExtension of the file to delete GUID</param>
+        /// <param name="folderId">Parent folder of the file to delete GUID</param>
         /// <returns>Indicator if the operation succeeded</returns>
         [ComVisible(true)]
         public bool DeleteFile([MarshalAs(UnmanagedType.LPWStr)] string fileId, [MarshalAs(UnmanagedType.LPWStr)] string folderId)
@@ -1182,10 +1182,10 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// A wrapper function which exposes two other wrapper functions that separately check if a folderExtension exists and if it does, creates a new one if one does not.
+        /// A wrapper function which exposes two other wrapper functions that separately check if a folder exists and if it does, creates a new one if one does not.
         /// </summary>
-        /// <param name="parentFolder">Path of the parent folderExtension where the folderExtension will be created</param>
-        /// <param name="newFolderName">The new folderExtension that will be created</param>
+        /// <param name="parentFolder">Path of the parent folder where the folder will be created</param>
+        /// <param name="newFolderName">The new folder that will be created</param>
         [ComVisible(false)]
         public void CheckFolderExistsAndCreate(string parentFolder, string newFolderName, out string folderId)
         {
@@ -1207,11 +1207,11 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Returns the parent folderExtension ID of the given argument and the response it exists in
+        /// Returns the parent folder ID of the given argument and the response it exists in
         /// </summary>
         /// <param name="folderId">Folder ID</param>
         /// <param name="response">Storage response</param>
-        /// <returns>Parent folderExtension ID or an empty string</returns>
+        /// <returns>Parent folder ID or an empty string</returns>
         [ComVisible(false)]
         public string GetFolderParentId(string folderId, StorageResponse response)
         {
@@ -1239,11 +1239,11 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Returns the parent folderExtension ID of the given argument and the response it exists in referenced by the responseHandle
+        /// Returns the parent folder ID of the given argument and the response it exists in referenced by the responseHandle
         /// </summary>
         /// <param name="folderId">Folder ID</param>
         /// <param name="responseHandle">Storage response</param>
-        /// <returns>Parent folderExtension ID or an empty string</returns>
+        /// <returns>Parent folder ID or an empty string</returns>
         [ComVisible(true)]
         public string GetFolderParentId([MarshalAs(UnmanagedType.LPWStr)] string folderId, int responseHandle)
         {
@@ -1274,7 +1274,7 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Updates/renames the file object in the given folderExtension
+        /// Updates/renames the file object in the given folder
         /// </summary>
         /// <param name="fileId">File object we need to update</param>
         /// <param name="folderId">Folder object the update/rename file object is in</param>
@@ -1330,10 +1330,10 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Updates/renames the folderExtension in the given parent folderExtension
+        /// Updates/renames the folder in the given parent folder
         /// </summary>
         /// <param name="folderId">Folder object we need to update</param>
-        /// <param name="folderName">Name of the folderExtension at the time of query</param>
+        /// <param name="folderName">Name of the folder at the time of query</param>
         [ComVisible(true)]
         public void RenameFolder([MarshalAs(UnmanagedType.LPWStr)] string folderId, [MarshalAs(UnmanagedType.LPWStr)] string folderName)
         {
@@ -1344,7 +1344,7 @@ namespace NorleZa.JALRANIXHelpers
         }
 
         /// <summary>
-        /// Copy a file from the given path to a new folderExtension.
+        /// Copy a file from the given path to a new folder.
         /// </summary>
         /// <param name="fileId">Source file Id that will be used to copy it</param>
         /// <param name="folderId">Source folder Id containing the source file</param>
