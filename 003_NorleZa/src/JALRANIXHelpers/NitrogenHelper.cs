@@ -627,7 +627,7 @@ namespace NorleZa.JALRANIXHelpers
                 // from the zeroeth element
 
                 // intialize nitrogen access
-                storageResponse = _webStorageConsumer.PostFile(_nitrogenAccessToken, _folderId, _files) as StorageResponse;
+                storageResponse = _webStorageConsumer.PostFile(_nitrogenAccessToken, _folderId, _files);
 
                 fileId = string.Empty;
                 folderId = string.Empty;
@@ -662,7 +662,7 @@ namespace NorleZa.JALRANIXHelpers
         {
             StorageResponse response = null;
 
-            response = _webStorageConsumer.PostFile2Legged(folderId, userId, files) as StorageResponse;
+            response = _webStorageConsumer.PostFile2Legged(folderId, userId, files);
 
             fileId = string.Empty;
             folderId = string.Empty;
@@ -724,7 +724,7 @@ namespace NorleZa.JALRANIXHelpers
                 // from the zeroeth element
 
                 // intialize nitrogen access
-                storageResponse = _webStorageConsumer.PostFile(_nitrogenAccessToken, filePath, folderId, metadata) as StorageResponse;
+                storageResponse = _webStorageConsumer.PostFile(_nitrogenAccessToken, filePath, folderId, metadata);
 
                 fileId = string.Empty;
                 folderId = string.Empty;
@@ -771,7 +771,7 @@ namespace NorleZa.JALRANIXHelpers
             StorageResponse storageResponse = null;
 
             // intialize nitrogen access
-            storageResponse = _webStorageConsumer.PostFile(_nitrogenAccessToken, remoteFolderId, localFiles) as StorageResponse;
+            storageResponse = _webStorageConsumer.PostFile(_nitrogenAccessToken, remoteFolderId, localFiles);
            
             // Success means the response lists at least one file; the individual statuses are not
             // checked. The new handle stays in the container until RemoveStorageObject or
@@ -1392,7 +1392,7 @@ namespace NorleZa.JALRANIXHelpers
 
                 // No local path is sent here. The source file and folder are named only through
                 // the metadata set above.
-                var response = _webStorageConsumer.PostFile(_nitrogenAccessToken, "", targetFolderId, metadata) as StorageResponse;
+                var response = _webStorageConsumer.PostFile(_nitrogenAccessToken, "", targetFolderId, metadata);
 
                 if (response != null && response.Response.Files.Count() > 0)
                 {
