@@ -340,7 +340,6 @@ namespace NorleZa.JALRANIXHelpers
 
             // intialize nitrogen access
             string itemQuery = "x-ads-id='" + objectId + "'";
-            string itemDepth = "1";
 
             // Both null and empty map to "@root" here. GetStorageResponse maps only the empty
             // string.
@@ -1071,7 +1070,6 @@ namespace NorleZa.JALRANIXHelpers
 
             // intialize nitrogen access
             string itemFilter = "x-ads-id='" + objectId + "'";
-            string itemDepth = "1";
 
             modified = 0;
             created = 0;
