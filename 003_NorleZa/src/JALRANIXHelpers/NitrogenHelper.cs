@@ -580,11 +580,11 @@ namespace NorleZa.JALRANIXHelpers
             switch (rootFolder)
             {
                 case (int)StorageRootPath.CloudProjects:
-                    return "Projects";
+                    return FabStorageConstants.CLOUD_PROJECTS_DIRECTORY;
                 case (int)StorageRootPath.NestingQueue:
-                    return "Nesting Queue";
+                    return FabStorageConstants.CLOUD_NESTING_QUEUE_DIRECTORY;
                 case (int)StorageRootPath.NestingComplete:
-                    return "Nesting Complete";
+                    return FabStorageConstants.CLOUD_NESTING_COMPLETE_DIRECTORY;
                 default:
                     return String.Empty;
             }
