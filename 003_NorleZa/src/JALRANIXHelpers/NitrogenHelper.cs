@@ -922,10 +922,10 @@ namespace NorleZa.JALRANIXHelpers
         [ComVisible(false)]
         public bool FolderExists(string folderName, StorageResponse response, out string folderId)
         {
-            StoredItem[] folderExists = response.Response.Folders;
+            StoredItem[] folderItems = response.Response.Folders;
             folderId = string.Empty;
 
-            if (folderExists != null)
+            if (folderItems != null)
             {
                 try
                 {
@@ -1003,7 +1003,7 @@ namespace NorleZa.JALRANIXHelpers
                 try
                 {
                     // The name match ignores case. Only presence is reported, not the id.
-                    var fileExist = response.Response.Files.Where(fileExists => string.Compare(fileExists.name, fileName, true) == 0);
+                    var fileExist = response.Response.Files.Where(file => string.Compare(file.name, fileName, true) == 0);
                     if (fileExist.Count() > 0)
                     {
                         exists = true;
