@@ -1441,8 +1441,8 @@ namespace NorleZa.JALRANIXHelpers
         private string GetCopyFileName(string filename, string index)
         {
             var newFileName = string.Empty;
-            string CurrentFileNameWithoutExtenstion = Path.GetFileNameWithoutExtension(filename);
-            string Extension = Path.GetExtension(filename);
+            string nameWithoutExtension = Path.GetFileNameWithoutExtension(filename);
+            string extension = Path.GetExtension(filename);
             string prevIndex = string.Empty;
 
             // Worked example for "Report.txt". Index "0" gives "Report Copy.txt". Index "1" on
@@ -1455,28 +1455,28 @@ namespace NorleZa.JALRANIXHelpers
                 prevIndex = (Convert.ToInt32(index) - 1).ToString();
                 // The suffix checks lower-case the stem, so "Copy", "copy" and "COPY" are treated
                 // alike. The extension is split off first and put back unchanged.
-                if (CurrentFileNameWithoutExtenstion.ToLower().EndsWith("copy(" + prevIndex + ")"))
+                if (nameWithoutExtension.ToLower().EndsWith("copy(" + prevIndex + ")"))
                 {
-                    newFileName = CurrentFileNameWithoutExtenstion.Substring(0, CurrentFileNameWithoutExtenstion.Length - prevIndex.Length - 1) + index + ")" + Extension;
+                    newFileName = nameWithoutExtension.Substring(0, nameWithoutExtension.Length - prevIndex.Length - 1) + index + ")" + extension;
                 }
-                else if (CurrentFileNameWithoutExtenstion.ToLower().EndsWith("copy"))
+                else if (nameWithoutExtension.ToLower().EndsWith("copy"))
                 {
-                    newFileName = CurrentFileNameWithoutExtenstion + "(" + index + ")" + Extension;
+                    newFileName = nameWithoutExtension + "(" + index + ")" + extension;
                 }
                 else if (prevIndex == "0")
                 {
-                    newFileName = CurrentFileNameWithoutExtenstion.Substring(0, CurrentFileNameWithoutExtenstion.Length - 2) + index + ")" + Extension;
+                    newFileName = nameWithoutExtension.Substring(0, nameWithoutExtension.Length - 2) + index + ")" + extension;
                 }
             }
             else
             {
-                if (CurrentFileNameWithoutExtenstion.ToLower().EndsWith("copy"))
+                if (nameWithoutExtension.ToLower().EndsWith("copy"))
                 {
-                    newFileName = CurrentFileNameWithoutExtenstion + "(1)" + Extension;
+                    newFileName = nameWithoutExtension + "(1)" + extension;
                 }
                 else
                 {
-                    newFileName = CurrentFileNameWithoutExtenstion + " Copy" + Extension;
+                    newFileName = nameWithoutExtension + " Copy" + extension;
                 }
 
             }
