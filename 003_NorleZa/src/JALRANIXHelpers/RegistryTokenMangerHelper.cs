@@ -19,8 +19,8 @@ namespace NorleZa.JALRANIXHelpers
         public static void UpdateRegKey(string key, string valueName, string value)
         {
             // Opens the key under HKEY_CURRENT_USER for writing, creating it when it is missing.
-            using (RegistryKey CurrentUserKey = Registry.CurrentUser.CreateSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
-                CurrentUserKey.SetValue(valueName, value, RegistryValueKind.String);
+            using (RegistryKey currentUserKey = Registry.CurrentUser.CreateSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
+                currentUserKey.SetValue(valueName, value, RegistryValueKind.String);
         }
 
         /// <summary>
@@ -31,12 +31,12 @@ namespace NorleZa.JALRANIXHelpers
         /// <returns></returns>
         public static string GetRegKeyValue(string key, string valueName)
         {
-            using (RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
+            using (RegistryKey currentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
             try
             {
                 // A missing key and a missing value both end up here as a null dereference. Either
                 // one gives an empty string instead of an exception.
-                return CurrentUserKey.GetValue(valueName).ToString();
+                return currentUserKey.GetValue(valueName).ToString();
             }
             catch (NullReferenceException)
             {
@@ -53,14 +53,14 @@ namespace NorleZa.JALRANIXHelpers
         {
             try
             {
-                using (RegistryKey CurrentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
+                using (RegistryKey currentUserKey = Registry.CurrentUser.OpenSubKey(key, RegistryKeyPermissionCheck.ReadWriteSubTree))
                 {
                     // Only values directly under this key are deleted. Subkeys and their values are
                     // kept.
-                    string[] nameValues = CurrentUserKey.GetValueNames();
+                    string[] nameValues = currentUserKey.GetValueNames();
                     foreach (string nameVal in nameValues)
                     {
-                        CurrentUserKey.DeleteValue(nameVal);
+                        currentUserKey.DeleteValue(nameVal);
                     }
                     return true;
                 }
