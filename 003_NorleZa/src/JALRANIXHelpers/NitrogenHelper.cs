@@ -801,18 +801,14 @@ namespace NorleZa.JALRANIXHelpers
             WebHeaderCollection headers;
             // The response headers are discarded. Web callers pass the token explicitly; the COM
             // overload uses the stored token.
-            byte[] data = _webStorageConsumer.GetFile(accessToken, folderId, fileId, out headers);
-            return data;
+            return _webStorageConsumer.GetFile(accessToken, folderId, fileId, out headers);
         }
 
         [ComVisible(false)]
         public byte[] DownloadFile2Legged(string folderId, string fileId, string userId)
         {
-            byte[] data = null;
             // Uses a user id instead of a token; no response headers are requested.
-            data = _webStorageConsumer.GetFile2Legged(folderId, fileId, userId);
-
-            return data;
+            return _webStorageConsumer.GetFile2Legged(folderId, fileId, userId);
 
         }
 
@@ -826,8 +822,7 @@ namespace NorleZa.JALRANIXHelpers
         public byte[] DownloadFile([MarshalAs(UnmanagedType.LPWStr)] string folderId, [MarshalAs(UnmanagedType.LPWStr)] string fileId)
         {
             WebHeaderCollection headers;
-            byte[] data = _webStorageConsumer.GetFile(_nitrogenAccessToken, folderId, fileId, out headers);
-            return data;
+            return _webStorageConsumer.GetFile(_nitrogenAccessToken, folderId, fileId, out headers);
         }
 
         /// <summary>
@@ -883,8 +878,7 @@ namespace NorleZa.JALRANIXHelpers
                 parentFolder = "@root";
             }
 
-            StorageResponse storageResponse = _webStorageConsumer.List(_nitrogenAccessToken, parentFolder);
-            return storageResponse;
+            return _webStorageConsumer.List(_nitrogenAccessToken, parentFolder);
         }
 
         /// <summary>
@@ -895,9 +889,7 @@ namespace NorleZa.JALRANIXHelpers
         [ComVisible(false)]
         public StoredItem[] ListFolders(StorageResponse response)
         {
-            StoredItem[] list = null;
-            list = response.Response.Folders;
-            return list;
+            return response.Response.Folders;
         }
 
         /// <summary>
@@ -908,9 +900,7 @@ namespace NorleZa.JALRANIXHelpers
         [ComVisible(false)]
         public StoredItem[] ListFiles(StorageResponse response)
         {
-            StoredItem[] list = null;
-            list = response.Response.Files;
-            return list;
+            return response.Response.Files;
         }
 
         /// <summary>
@@ -1150,18 +1140,16 @@ namespace NorleZa.JALRANIXHelpers
         public bool DeleteFile(string accessToken, string fileId, string folderId)
         {
             // Always returns true, whatever the DeleteFile call does.
-            bool result = true;
             _webStorageConsumer.DeleteFile(accessToken, folderId, fileId);
-            return result;
+            return true;
         }
 
         [ComVisible(false)]
         public bool DeleteFile2Legged(string folderId, string fileId, string userId)
         {
             // Always returns true, whatever the DeleteFile2Legged call does.
-            bool result = true;
             _webStorageConsumer.DeleteFile2Legged(folderId, fileId, userId);
-            return result;
+            return true;
         }
 
         /// <summary>
@@ -1174,9 +1162,8 @@ namespace NorleZa.JALRANIXHelpers
         public bool DeleteFile([MarshalAs(UnmanagedType.LPWStr)] string fileId, [MarshalAs(UnmanagedType.LPWStr)] string folderId)
         {
             // Always returns true, whatever the DeleteFile call does.
-            bool result = true;
             _webStorageConsumer.DeleteFile(_nitrogenAccessToken, folderId, fileId);
-            return result;
+            return true;
         }
 
         /// <summary>
