@@ -472,30 +472,21 @@ Public Class frmWebConnect
         Dim wb As New System.Net.WebClient 'Web client
         Dim downLoadCount As Integer 'Total Number of items for the progress bar when downloading
         Dim downlaodFileText As String 'String will contain the progress message text displayed during download
-        Dim modelDocsArray() As String 'String array used for creating an array for the associated Model Documents
         Dim modelDocFilePath As String 'Variable to store the Model Docs File Directory
         Dim modelID As String 'Variable to store the ModelID
         Dim k As Integer 'Integer used to the download loop
         Dim downloadedCount As Integer = 0 'Integer stores the count number of downloaded files
         Dim webDocName As String 'webDoc location
-        Dim webImportFile As String 'webImportFile Web location
         Dim webImportOriginalFileName As String 'webImportFileName stored on the local machine
         Dim webImportFileCachedName As String 'this is the GUID concatendated filename from the CDN
         Dim webImageFile As String 'WebImageFile Web Location
-        Dim resultFileSize As String 'Resulting File Size
-        Dim webImportUpdateType As String 'Webimportupdate per item file type
-        Dim webImportNotes As String 'String containing the Web Import Notes
         Dim modelDescription As String 'String containing the user friendly model descriptions for notifications to the user
         Dim webImportFileDateSubmitted As String 'Variable to store the dateSubmitted
         Dim modelType As String ' Stores the variable for the model type
         Dim webImportUserName As String 'Variabel to store the UserName
         Dim modelRevisionNumber As String 'Variable to store the Model RevisionNumber
-        Dim webImageWidth As Integer 'Variable to store the model Image Width
-        Dim webImageHeight As Integer 'Variable to store the Model Image Height
-        Dim webImageFileName As String 'Variable to store the WebImageFileName
         Dim webImageFileOriginalFileName As String 'Variable to store the WebImageFileOriginalFileName
         Dim webModelDefaultPath As String 'Variable to store the lead directory path of the user submitted model
-        Dim modelType2 As String 'Variable to store the string value of the modelType for the filepaths
 
 #Region "Install Package"
         If operation = ContentOperation.InstallPackage Then
@@ -976,7 +967,6 @@ Public Class frmWebConnect
         Dim modelDateSubmitted As String
         Dim dataRow As DataRow
         Dim modelID As String
-        Dim i As Integer 'Variable to track count in dt
         Dim modelLibName As String
         Dim modelDescription As String
         Dim modelManufacturer As String
@@ -996,21 +986,16 @@ Public Class frmWebConnect
         Dim pkField() As DataColumn 'Holds the primarykey field
         Dim selectItems As ListViewItem
         Dim condICo As DataColumn
-        Dim condMCo As DataColumn
         Dim condIColumn As DataColumn
         Dim condMColumn As DataColumn
         Dim UnitsColumn As DataColumn
-        Dim nameColumn As DataColumn
         Dim bomColumn As DataColumn
         Dim fileNameColumn As DataColumn
         Dim updatedColumn As DataColumn
-        Dim submittedColumn As DataColumn
         Dim manufacturerColumn As DataColumn
         Dim modelnameColumn As DataColumn
         Dim rowidColumn As DataColumn
-        Dim uidColumn As DataColumn
         Dim revColumn As DataColumn
-        Dim impUnitColum As DataColumn
         Dim modelUnitColum As DataColumn
         Dim submitterColumn As DataColumn
         Dim fileSizeColumn As DataColumn
