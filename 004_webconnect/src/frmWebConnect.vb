@@ -86,12 +86,6 @@ Public Class frmWebConnect
 
             'Below are the datatables that are used to populate the manufacturer list combox
             Dim dtManufacturer As New DataTable
-            Dim manufacturerAutoComp As New AutoCompleteStringCollection
-
-            'Below are tooltip that are used in the form to display information to the user
-            Dim toolTip2 As New ToolTip
-            Dim toolTip3 As New ToolTip
-            Dim toolTip4 As New ToolTip
 
             dtManufacturer = client.getSearchManufacturers() 'Call the webservice and get the Manufacturer list to be displayed in the combobox
 
@@ -403,7 +397,6 @@ Public Class frmWebConnect
         Dim imgLocation As String ' holds webImagelcoation
         Dim imgCacheLocation As String 'location of image on hard disk
         Dim newPictureLocation As Point 'new point location dimension of picturebox
-        Dim toolTip As New ToolTip
         Dim pbox As PictureBox 'pictureBox Object
         itemIndex = e.DataRepeaterItem.ItemIndex 'set index
 
@@ -469,7 +462,6 @@ Public Class frmWebConnect
             MessageBox.Show("No Content Selected for Download", "No Selection", MessageBoxButtons.OK, MessageBoxIcon.Information) : Return False
         End If
 
-        Dim wb As New System.Net.WebClient 'Web client
         Dim downLoadCount As Integer 'Total Number of items for the progress bar when downloading
         Dim downlaodFileText As String 'String will contain the progress message text displayed during download
         Dim modelDocFilePath As String 'Variable to store the Model Docs File Directory
@@ -532,19 +524,7 @@ Public Class frmWebConnect
         End If
 #End Region
 
-        Dim fileTempDirectory As String = String.Empty
-        Dim docDirectory As String = String.Empty
-        Dim itmFilename As String = String.Empty
-        Dim updateProdDocs As Collection = New Collection 'Declare  a collection that tracks objects added to a temp directory to be compressed
         Dim modelImage As String = String.Empty
-        Dim ExistingImage As String = String.Empty
-        Dim ExistingModel As String = String.Empty
-        Dim webImportType As String = String.Empty
-        Dim modelRev As String = String.Empty
-        Dim webImportImageOriginalFileName As String = String.Empty
-        Dim webModelDocsArray As String = String.Empty
-        Dim modelDocsToAdd As String = String.Empty
-        Dim modelLevel As String = String.Empty
         Dim webDocLocation As String = String.Empty
 
         downlaodFileText = "The following model files have been downloaded" & System.Environment.NewLine & System.Environment.NewLine
@@ -746,7 +726,7 @@ Public Class frmWebConnect
                     filesCreated.Add(xmlFileName)
                     'Create a temp directory to copy the downloaded files to
                     If Not Directory.Exists(tempPath) Then
-                        Dim di As DirectoryInfo = Directory.CreateDirectory(tempPath)
+                        Directory.CreateDirectory(tempPath)
                     End If
 
                     'Move the files that were created into the temp directory
@@ -817,7 +797,7 @@ Public Class frmWebConnect
         Try
             Try
                 If Not Directory.Exists(tempDir) Then
-                    Dim di As DirectoryInfo = Directory.CreateDirectory(tempDir)
+                    Directory.CreateDirectory(tempDir)
                 End If
                 IO.Compression.ZipFile.ExtractToDirectory(iezFileName, tempDir)
 
@@ -905,7 +885,6 @@ Public Class frmWebConnect
     'Takes the selected item in the listview, in this case the downloadList and pops the entry into the search list
     Private Sub GoToModelEntryToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles GoToModelEntryToolStripMenuItem.Click
         Dim dr As DataRow
-        Dim dt As New DataTable
         Dim dlItem As ListViewItem
         Dim modelID As String
         Dim modelDescription As String = Nothing
@@ -1161,7 +1140,6 @@ Public Class frmWebConnect
         Dim htmlNotes As String = String.Empty 'Variable declarlation to store the html string
         Dim senderHtml As String = String.Empty 'variable Declaration to store the html string
         Dim bottomHtml As String = String.Empty 'Variable declaration to store the string part 2
-        Dim htmlDocs As String = String.Empty 'Variable declaration for the modelDocuments html
         Dim modelDescription As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelDescription").ToString() 'Get the user friendly model description
 
         dtModelNotes = client.getModelNotes(modelID) 'Cache the datatable returned by the webservice
@@ -1196,12 +1174,10 @@ Public Class frmWebConnect
     'Creates a table of the associated documents of the model
     Public Function modelDocs() As String
         Dim modelID As New Guid(dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelID").ToString) 'Cast the model id
-        Dim modelType As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelType").ToString
         Dim dtModelDocs As New DataTable 'Datatable to store the returning modelDocs
         Dim htmlDocs As String = String.Empty 'Variable declarlation to store the html string
         Dim senderHtml As String = String.Empty 'Variable declaration for the modelDocs html part
         Dim bottomHtml As String = String.Empty 'Variable declaration for the hmtl part of the modeldocs
-        Dim modelDescription As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelDescription").ToString() 'Get the user friendly model description
         Dim webDocLocation As String = siteAddress & "Documents/" 'Variable to store the modelDocs filepath on the site
         Dim webDocs As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelDocs").ToString() 'variable to store a string that checks that there are Associated Docs
 
