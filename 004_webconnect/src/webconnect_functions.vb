@@ -57,8 +57,7 @@ Public Class webconnect_functions
             Return LoginInfo
 
         Catch ex As Exception
-            Dim LoginInfo As ArrayList = Nothing
-            Return LoginInfo
+            Return Nothing
         Finally
             My.Computer.Registry.CurrentUser.Close()
         End Try
