@@ -52,7 +52,7 @@ Public Class frmWebConnect
 
             If cmdArgs.FirstOrDefault(Function(x) x.StartsWith("-xml=")) IsNot Nothing Then
                 'Check if the incoming arguments contained the required "-xml=" parameter and store the filename if it exists
-                xmlFileName = cmdArgs.First(Function(x) x.StartsWith("-xml=")).Replace("-xml=", "").ToString()
+                xmlFileName = cmdArgs.First(Function(x) x.StartsWith("-xml=")).Replace("-xml=", "")
                 hasCmdParams = True
             Else
                 hasCmdParams = False : MessageBox.Show("Incorrect Parameters", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
