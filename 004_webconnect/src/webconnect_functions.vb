@@ -7,19 +7,19 @@ Public Class webconnect_functions
         Try
 
             Dim webFileName As String
-            Dim modelImg As New System.Uri(webFilePath)
+            Dim webFileUri As New System.Uri(webFilePath)
             webFileName = webFilePath.Remove(0, webFilePath.LastIndexOf("/") + 1)
 
             If fileType = "Image" Then
                 If Not System.IO.File.Exists(exeWorkingDir & "/WebconnectImages/" & webFileName) Then
-                    wc.DownloadFile(modelImg, exeWorkingDir & "/" & webFileName)
+                    wc.DownloadFile(webFileUri, exeWorkingDir & "/" & webFileName)
                 Else
                     System.IO.File.Copy(exeWorkingDir & "/WebconnectImages/" & webFileName, exeWorkingDir & "/" & webFileName, True)
                 End If
 
             Else
                 'path & file name
-                wc.DownloadFile(modelImg, exeWorkingDir & "/" & webFileName)
+                wc.DownloadFile(webFileUri, exeWorkingDir & "/" & webFileName)
             End If
 
             Return True
@@ -31,21 +31,21 @@ Public Class webconnect_functions
     End Function
     Public Shared Function getRegistryEntries() As ArrayList
         Try
-            Dim Uanme = ""
+            Dim Uname = ""
             Dim Pword = ""
             Dim LoginInfo As New ArrayList
-            Dim keyExists As Boolean
+            Dim keyMissing As Boolean
             Using webconnectKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\LANVEDEX\Webconnect")
-                keyExists = webconnectKey Is Nothing
+                keyMissing = webconnectKey Is Nothing
             End Using
-            If keyExists = False Then
-                Uanme = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
+            If keyMissing = False Then
+                Uname = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Username", "")
                 Pword = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\LANVEDEX\Webconnect", "Password", "")
                 ' The password is stored protected for the current user (see writeRegistryEntries)
                 If Pword <> "" Then Pword = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(Pword), Nothing, DataProtectionScope.CurrentUser))
 
 
-                LoginInfo.Add(Uanme)
+                LoginInfo.Add(Uname)
                 LoginInfo.Add(Pword)
             Else
                 ' create if doesn't exist
