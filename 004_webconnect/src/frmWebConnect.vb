@@ -189,7 +189,7 @@ Public Class frmWebConnect
                     End If
                 Next
             End If
-        Catch FileNotFoundException As Exception
+        Catch ex As Exception
         End Try
     End Sub
 #End Region
@@ -220,7 +220,7 @@ Public Class frmWebConnect
                     End If
                 Next
             End If
-        Catch FileNotFoundException As Exception
+        Catch ex As Exception
         End Try
     End Sub
 #End Region
@@ -251,7 +251,7 @@ Public Class frmWebConnect
                     End If
                 Next
             End If
-        Catch FileNotFoundException As Exception
+        Catch ex As Exception
         End Try
     End Sub
 #End Region
