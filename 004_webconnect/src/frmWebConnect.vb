@@ -465,7 +465,7 @@ Public Class frmWebConnect
         Dim downLoadCount As Integer 'Total Number of items for the progress bar when downloading
         Dim downlaodFileText As String 'String will contain the progress message text displayed during download
         Dim modelDocFilePath As String 'Variable to store the Model Docs File Directory
-        Dim modelID As String 'Variable to store the ModelID
+        Dim modelFileName As String 'Variable to store the model file name
         Dim k As Integer 'Integer used to the download loop
         Dim downloadedCount As Integer = 0 'Integer stores the count number of downloaded files
         Dim webDocName As String 'webDoc location
@@ -476,7 +476,7 @@ Public Class frmWebConnect
         Dim webImportFileDateSubmitted As String 'Variable to store the dateSubmitted
         Dim modelType As String ' Stores the variable for the model type
         Dim webImportUserName As String 'Variabel to store the UserName
-        Dim modelRevisionNumber As String 'Variable to store the Model RevisionNumber
+        Dim modelID As String 'Variable to store the ModelID
         Dim webImageFileOriginalFileName As String 'Variable to store the WebImageFileOriginalFileName
         Dim webModelDefaultPath As String 'Variable to store the lead directory path of the user submitted model
 
@@ -560,14 +560,14 @@ Public Class frmWebConnect
                 'First Set all of the appropriate web file and image locations and the associated model information
                 modelDescription = dtDownload.Rows(k)("ModelDescription")
                 webModelDefaultPath = dtDownload.Rows(k)("ModelDefaultPath")
-                modelID = dtDownload.Rows(k)("ModelFileName").ToString.Remove(0, dtDownload.Rows(k)("ModelFileName").LastIndexOf("/") + 1)
+                modelFileName = dtDownload.Rows(k)("ModelFileName").ToString.Remove(0, dtDownload.Rows(k)("ModelFileName").LastIndexOf("/") + 1)
                 webImportFileDateSubmitted = dtDownload.Rows(k)("DateSubmitted")
                 webImportUserName = dtDownload.Rows(k)("Username")
                 modelType = dtDownload.Rows(k)("ModelType")
                 modelImage = dtDownload.Rows(k)("ModelImageFileName").ToString.Remove(0, dtDownload.Rows(k)("ModelImageFileName").LastIndexOf("/") + 1)
                 webImportOriginalFileName = dtDownload.Rows(k)("ModelOriginalFileName")
                 webImageFileOriginalFileName = dtDownload.Rows(k)("ModelImageOriginalFileName")
-                modelRevisionNumber = dtDownload.Rows(k)("ModelID")
+                modelID = dtDownload.Rows(k)("ModelID")
                 webDocLocation = dtDownload.Rows(k)("ModelDocs")
                 webImportFileCachedName = siteAddress & dtDownload.Rows(k)("ModelFileName")
                 webImageFile = siteAddress & "Models/" & modelType & "/Images/" & modelImage
@@ -582,17 +582,17 @@ Public Class frmWebConnect
 
                     'Adds the image and object to be compressed in the case we are wanting to save a package
                     If operation = ContentOperation.CreatePackage Then
-                        filesCreated.Add(modelID) : filesCreated.Add(modelImage)
+                        filesCreated.Add(modelFileName) : filesCreated.Add(modelImage)
                     End If
 
                     'Add to the download link the current model
-                    recordDownload(modelRevisionNumber)
+                    recordDownload(modelID)
 
                     'Add the object downloaded to the downloadFile text
                     downlaodFileText += modelDescription & System.Environment.NewLine
 
 
-                    If System.IO.Path.GetExtension(modelID).ToLower = ".iez" AndAlso Not String.IsNullOrEmpty(webDocLocation) Then
+                    If System.IO.Path.GetExtension(modelFileName).ToLower = ".iez" AndAlso Not String.IsNullOrEmpty(webDocLocation) Then
                         For Each item In webDocLocation.Split(","c)
                             'Seperate the contents into segments based on the location of the / character and then parse the directory and allowable types
                             If Not String.IsNullOrEmpty(item) Then
@@ -609,7 +609,7 @@ Public Class frmWebConnect
                                                 filesCreated.Add(tempArray(0).Trim()) 'Add the file created to the local list of files created
                                             End If
 
-                                            If ExtractITM(fileWriter, modelID, tempArray(0), webImportFileDateSubmitted, webImportUserName, downloadedCount, tempArray(1), filesCreated, modelImage, webImageFileOriginalFileName) = True Then
+                                            If ExtractITM(fileWriter, modelFileName, tempArray(0), webImportFileDateSubmitted, webImportUserName, downloadedCount, tempArray(1), filesCreated, modelImage, webImageFileOriginalFileName) = True Then
                                                 isITMDownloaded = True
                                             End If
                                         End If
@@ -634,7 +634,7 @@ Public Class frmWebConnect
                     fileWriter.WriteStartElement("file")
                     fileWriter.WriteAttributeString("type", "object")
                     fileWriter.WriteAttributeString("originalfilename", webImportOriginalFileName)
-                    fileWriter.WriteString(modelID)
+                    fileWriter.WriteString(modelFileName)
                     fileWriter.WriteEndElement()
 
                     'Add the image files to the XML File
@@ -695,7 +695,7 @@ Public Class frmWebConnect
                     fileWriter.WriteStartElement("file")
                     fileWriter.WriteAttributeString("type", "object")
                     fileWriter.WriteAttributeString("originalfilename", webImportOriginalFileName)
-                    fileWriter.WriteString(modelID)
+                    fileWriter.WriteString(modelFileName)
                     fileWriter.WriteEndElement()
 
                     fileWriter.WriteStartElement("file")
