@@ -942,7 +942,7 @@ Public Class frmWebConnect
     Private Sub btntsAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btntsAdd.Click
         'Local variable declarations here
 
-        Dim modelLevel As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelDimensionTypeName").ToString
+        Dim modelUnits As String = dtSearch.Rows(DataRepeater1.CurrentItemIndex).Item("ModelDimensionTypeName").ToString
         Dim modelDateSubmitted As String
         Dim dataRow As DataRow
         Dim modelID As String
@@ -964,18 +964,18 @@ Public Class frmWebConnect
         Dim modelDefaultPath As String
         Dim pkField() As DataColumn 'Holds the primarykey field
         Dim selectItems As ListViewItem
-        Dim condICo As DataColumn
-        Dim condIColumn As DataColumn
-        Dim condMColumn As DataColumn
-        Dim UnitsColumn As DataColumn
-        Dim bomColumn As DataColumn
+        Dim modelIDColumn As DataColumn
+        Dim descriptionColumn As DataColumn
+        Dim manufacturerColumn As DataColumn
+        Dim submittedColumn As DataColumn
+        Dim modelTypeColumn As DataColumn
         Dim fileNameColumn As DataColumn
         Dim updatedColumn As DataColumn
-        Dim manufacturerColumn As DataColumn
+        Dim docsColumn As DataColumn
         Dim modelnameColumn As DataColumn
-        Dim rowidColumn As DataColumn
+        Dim defaultPathColumn As DataColumn
         Dim revColumn As DataColumn
-        Dim modelUnitColum As DataColumn
+        Dim typeDescriptionColumn As DataColumn
         Dim submitterColumn As DataColumn
         Dim fileSizeColumn As DataColumn
         Dim impImageColumn As DataColumn
@@ -984,9 +984,9 @@ Public Class frmWebConnect
         Dim imgHeightColumn As DataColumn
 #Region "Check UnitType"
         'Check that the unit types are the same
-        If isMetric = True And modelLevel.ToLower = "imperial" Then
+        If isMetric = True And modelUnits.ToLower = "imperial" Then
             MessageBox.Show("Download Imperial Content to Metric Configuration", "Invalid Operation", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-        ElseIf isMetric = False And modelLevel.ToLower = "metric" Then
+        ElseIf isMetric = False And modelUnits.ToLower = "metric" Then
             MessageBox.Show("Download Metric Content to Imperial Configuration", "Invalid Operation", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Else
 #End Region
@@ -1018,37 +1018,37 @@ Public Class frmWebConnect
             If dtDownload.Columns.Count = 0 Then
 
                 'Create the datatable for all new selections
-                condICo = New DataColumn("ModelID")
-                condICo.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(condICo)
+                modelIDColumn = New DataColumn("ModelID")
+                modelIDColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(modelIDColumn)
 
-                condIColumn = New DataColumn("ModelDescription")
-                condIColumn.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(condIColumn)
+                descriptionColumn = New DataColumn("ModelDescription")
+                descriptionColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(descriptionColumn)
 
                 modelnameColumn = New DataColumn("ModelOriginalFileName")
                 modelnameColumn.DataType = System.Type.GetType("System.String")
                 dtDownload.Columns.Add(modelnameColumn)
 
-                condMColumn = New DataColumn("ManufacturerName")
-                condMColumn.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(condMColumn)
+                manufacturerColumn = New DataColumn("ManufacturerName")
+                manufacturerColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(manufacturerColumn)
 
-                UnitsColumn = New DataColumn("DateSubmitted")
-                UnitsColumn.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(UnitsColumn)
+                submittedColumn = New DataColumn("DateSubmitted")
+                submittedColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(submittedColumn)
 
                 updatedColumn = New DataColumn("ModelUpdated")
                 updatedColumn.DataType = System.Type.GetType("System.String")
                 dtDownload.Columns.Add(updatedColumn)
 
-                modelUnitColum = New DataColumn("ModelTypeDescription")
-                modelUnitColum.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(modelUnitColum)
+                typeDescriptionColumn = New DataColumn("ModelTypeDescription")
+                typeDescriptionColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(typeDescriptionColumn)
 
-                bomColumn = New DataColumn("ModelType")
-                bomColumn.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(bomColumn)
+                modelTypeColumn = New DataColumn("ModelType")
+                modelTypeColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(modelTypeColumn)
 
                 revColumn = New DataColumn("ModelRevisionNumber")
                 revColumn.DataType = System.Type.GetType("System.String")
@@ -1083,15 +1083,15 @@ Public Class frmWebConnect
                 fileNameColumn.DataType = System.Type.GetType("System.String")
                 dtDownload.Columns.Add(fileNameColumn)
 
-                manufacturerColumn = New DataColumn("ModelDocs")
-                manufacturerColumn.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(manufacturerColumn)
+                docsColumn = New DataColumn("ModelDocs")
+                docsColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(docsColumn)
 
-                rowidColumn = New DataColumn("ModelDefaultPath")
-                rowidColumn.DataType = System.Type.GetType("System.String")
-                dtDownload.Columns.Add(rowidColumn)
+                defaultPathColumn = New DataColumn("ModelDefaultPath")
+                defaultPathColumn.DataType = System.Type.GetType("System.String")
+                dtDownload.Columns.Add(defaultPathColumn)
 
-                pkField(0) = condICo
+                pkField(0) = modelIDColumn
                 dtDownload.PrimaryKey = pkField
 
             End If
