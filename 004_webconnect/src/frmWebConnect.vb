@@ -914,7 +914,7 @@ Public Class frmWebConnect
         Dim dr As DataRow
         Dim modelID As String
         Dim modelDesc As String
-        Dim ModelID2 As String
+        Dim rowModelID As String
         Dim dlItem As ListViewItem
         Dim i As Integer
 
@@ -930,9 +930,9 @@ Public Class frmWebConnect
         For i = 0 To dtDownload.Rows.Count - 1
             itm = New ListViewItem
             modelDesc = dtDownload.Rows(i).Item("ModelDescription").ToString
-            ModelID2 = dtDownload.Rows(i).Item("ModelID").ToString
+            rowModelID = dtDownload.Rows(i).Item("ModelID").ToString
             itm.Text = modelDesc
-            itm.Tag = ModelID2
+            itm.Tag = rowModelID
             lstDownLoadList.Items.Add(itm)
         Next
     End Sub
